@@ -31,7 +31,7 @@ namespace SysaVo.ChartFX.Borders
 			{
 				BorderHelper.PaintBorderBackground(ref pi, ref rSquare, null, backFlags.PrimaryColor, null);
 			}
-			Graphics g = pi.graph.Graphics;
+			Graphics g = pi.gx.Graphics;
 			ImageSlice msMask = MaskImages[shape];
 			ImageSlice msdst = Images[shape];
 
@@ -51,7 +51,7 @@ namespace SysaVo.ChartFX.Borders
 			int	xMask = rcMaskOri.X, yMask = rcMaskOri.Y, widthMask = rcMaskOri.Width, heightMask = rcMaskOri.Height;
 
 			bool drawLines = false;
-			Graphics g = pi.graph.Graphics;
+			Graphics g = pi.gx.Graphics;
 			if ((Flags & PainterFlags.MaskScale) == 0 || extent == 0)
 			{
 				if (vert)
@@ -170,7 +170,7 @@ namespace SysaVo.ChartFX.Borders
 		{
 			ImageAttributes imgAttr = CreateAttributes(pi.adornmentInfo.clrExternal);
 
-			Graphics g = pi.graph.Graphics;
+			Graphics g = pi.gx.Graphics;
 			DrawAttrib(g, BorderCode.InnerLeftTop, new Point(0, 0), imgAttr);
 			DrawAttrib(g, BorderCode.InnerRightTop, new Point(rLogicalShift.Right, 0), imgAttr);
 			DrawAttrib(g, BorderCode.InnerLeftBottom, new Point(0, rLogicalShift.Bottom), imgAttr);

@@ -10,8 +10,12 @@ namespace SysaVo.ChartFX.Borders
 
 	internal enum BorderOption
 	{
+		None = 0,
 		Primary = 1,
 		Secondary = 2,
+		FillBack = 4,
+		InternalRect = 8,
+		NoBackground = 16,
 	}
 
 	#endregion
@@ -20,10 +24,10 @@ namespace SysaVo.ChartFX.Borders
 
 	internal enum BorderFlagSet
 	{
-		Flag1 = 0x0001,
-		Flag2 = 0x0002,
-		Flag4 = 0x0004,
-		Flag8 = 0x0008,
+		FromLeft = 0x0001,
+		StretchWidth = 0x0002,
+		FromTop = 0x0004,
+		StretchHeight = 0x0008,
 	}
 
 	#endregion
@@ -45,15 +49,15 @@ namespace SysaVo.ChartFX.Borders
 
 	internal enum BorderCode
 	{
-		Left				= 256,
+		LeftInfluence		= 256,
 		Center				= 512,
-		Right				= 1024,
+		RightInfluence		= 1024,
 		HorizontalTile		= 2048,
-		Top					= 4096,
-		Middle				= 8192,
-		Bottom				= 16384,
+		TopInfluence		= 4096,
+		MiddleInfluence		= 8192,
+		BottomInfluence		= 16384,
 		VerticalTile		= 32768,
-		Inner				= 65536,
+		SafeMask			= 65536,
 		PlacementMask		= 130816,
 		Piece1				= 1,
 		Piece2				= 2,
@@ -108,6 +112,34 @@ namespace SysaVo.ChartFX.Borders
 		ExtraBottomLeft		= 16664,
 		ExtraTopRight		= 5145,
 		ExtraBottomRight	= 17434,
+		RightSide			= RightInfluence,
+		BottomSide			= BottomInfluence,
+		TopLeft				= OuterTopLeft,
+		LeftTop				= OuterTopLeft,
+		Left				= OuterLeft,
+		Left_Middle			= OuterLeft,
+		BottomLeft			= OuterBottomLeft,
+		LeftBottom			= OuterBottomLeft,
+		Top					= OuterTop,
+		Top_Middle			= OuterTop,
+		Bottom				= OuterBottom,
+		Bottom_Middle		= OuterBottom,
+		TopRight			= OuterTopRight,
+		RightTop			= OuterTopRight,
+		Right				= OuterRight,
+		Right_Middle		= OuterRight,
+		BottomRight			= OuterBottomRight,
+		RightBottom			= OuterBottomRight,
+		SeparatorHorzLeft	= HorizontalPiece9,
+		SeparatorHorz		= HorizontalPiece10,
+		SeparatorHorzRight	= HorizontalPiece11,
+		SeparatorVertTop	= VerticalPiece12,
+		SeparatorVert		= VerticalPiece13,
+		SeparatorVertBottom	= VerticalPiece14,
+		InnerLeftTop		= InnerTopLeft,
+		InnerRightTop		= InnerTopRight,
+		InnerLeftBottom		= InnerBottomLeft,
+		InnerRightBottom	= InnerBottomRight,
 	}
 
 	#endregion
@@ -145,6 +177,7 @@ namespace SysaVo.ChartFX.Borders
 		Numbered =		0x0001,		// appends a running index to the bitmap name to extract
 		NoTrim =		0x0002,		// keeps a trailing '01' when building bitmap names
 		Scaled =		0x0004,
+		UseRelativePath =	0x0008,
 	}
 	#endregion
 }

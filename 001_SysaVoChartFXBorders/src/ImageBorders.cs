@@ -96,6 +96,8 @@ namespace SysaVo.ChartFX.Borders
 		InternalRect =    0x1000000,// allow external control over the internal rect drawing
 		InternalRectExtra = 0x2000000,	// allow external control over the internal rect extra drawing
 		AdvancedDib =	0x4000000,	// painter generating dib in a specific way
+		EdgeMask =		0x1000,		// all definitions include an edge mask
+		Shadow =		0x2000,		// the border has a shadow element
 	}
 
 	#endregion
@@ -154,13 +156,13 @@ namespace SysaVo.ChartFX.Borders
 			ToolBorder tool = pi.adornmentInfo.toolBorder;
 			if (adorn != null && tool != ToolBorder.Off)
 			{
-				if ((adorn.Draw(AdornmentItem.BorderBackground, pi.gr, ref rc, ref pi.adornmentInfo, ref pi) & AdornmentResult.Normal) != 0)
+				if ((adorn.Draw(AdornmentItem.BorderBackground, pi.gx, ref rc, ref pi.adornmentInfo, ref pi) & AdornmentFlags.Painted) != 0)
 					return;
 			}
 			if (clrFill.A != 255 && host != null)
 				host.PaintBackground(ref pi, ref rc, tool);
 			Brush internalBrush = new SolidBrush(clrFill);
-			pi.gr.FillRectangle(internalBrush, rc);
+			pi.gx.FillRectangle(internalBrush, rc);
 			internalBrush.Dispose();
 		}
 

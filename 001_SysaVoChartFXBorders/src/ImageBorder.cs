@@ -509,7 +509,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		Rectangle rOrig = rect;
 		int dx, dy;
 		IGraphicsEx gx = pi.gx;
-		if ((m_MbmDib.Flags & PainterFlags.GradientList) != 0) {
+		if ((m_MbmDib.Flags & PainterFlags.GradientList) != 0 && m_b.FrameAmbient != null) {
 			Rectangle[] rects = m_b.ComputeRects(m_MbmDib.GradientSegments, rect);
 			if (rects != null) {
 				Color clrFrom = m_b.FrameAmbient.GetElementColor(m_MbmDib.ColorSource, m_b.FallbackColor);

@@ -27,16 +27,19 @@ namespace SysaVo.ChartFX.Borders
 				return;
 
 			Rectangle r = allShapes[index];
-			Bitmap src = this[shape].Image;
-			if (src == null || r.Width <= 0 || r.Height <= 0)
+			if (r.Width <= 0 || r.Height <= 0)
 				return;
 
+			// the stock's pieces (15 to 22) come from the mask bitmap, the others from the set's own
 			if (bitmaps == null)
 			{
 				bitmaps = new Bitmap[allShapes.Length];
 				for (int i = 0; i < bitmaps.Length; i ++)
 					bitmaps[i] = (i >= 15 && i <= 22) ? maskBitmap : bitmap;
 			}
+			Bitmap src = bitmaps[index];
+			if (src == null)
+				return;
 
 			bool alongX = (shape & BorderCode.HorizontalTile) != 0;
 			bool alongY = (shape & BorderCode.VerticalTile) != 0;

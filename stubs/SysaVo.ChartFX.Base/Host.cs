@@ -19,7 +19,7 @@ namespace SysaVo.ChartFX.Base
 		}
 	}
 
-	/// <summary>The chart: its ambient colors, a repaint flag and the elements an adornment asks for.</summary>
+	/// <summary>The chart: its ambient colors, a repaint flag and the elements (with their places) an adornment asks for.</summary>
 	public class AdornmentHost : IAdornmentHost
 	{
 		private readonly FrameAmbient ambient = new FrameAmbient();
@@ -34,12 +34,6 @@ namespace SysaVo.ChartFX.Base
 		public void DrawElement(IGraphicsEx g, AdornmentElement element, ref Rectangle r)
 		{
 			Elements[element] = r;
-			if (g == null || r.IsEmpty)
-				return;
-			ElementColor source;
-			ElementColors.TryGetValue(element, out source);
-			using (Brush brush = new SolidBrush(ambient.GetElementColor(source, Color.Gray)))
-				g.FillRectangle(brush, r);
 		}
 
 		public void PaintBackground(ref PaintInfo pi, ref Rectangle r, ToolBorder tool)

@@ -484,7 +484,7 @@ Public Class Form1
         'Copia della cartella explorer files, solo se la stessa è presente all'interno della cartella di upload
         If IO.Directory.Exists(source_folder & folders_server(1) & "\") Then
             cartella_copiatura = My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\" & folders_server(1) & "\"
-            CopyDirectory(source_folder & folders_server(1) & " \", cartella_copiatura, True)
+            CopyDirectory(source_folder & folders_server(1) & "\", cartella_copiatura, True)
         End If
 
         'Creazione del Log di Aggiornamento

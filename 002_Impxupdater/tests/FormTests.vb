@@ -3,8 +3,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub WindowOpensWithButtonsAndStatusBar()
-        Using f As New Impxupdater.Form1()
-            f.Show()
+        Using f As Impxupdater.Form1 = Open()
             Pump(0.3)
             Assert.True(f.Btn_check.Visible And f.Btn_download.Visible And f.Btn_cancel.Visible)
             Assert.True(f.Btn_check.Enabled)
@@ -22,10 +21,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub UnknownCustomerWarnsAndCloses()
-        Messages.Clear()
-        Dim f As New Impxupdater.Form1()
-        SetCustomer(f, "Nobody")
-        f.Show()
+        Dim f As Impxupdater.Form1 = Open(customer:="Nobody")
         Pump(2, Function() f.IsDisposed)
         Assert.True(Said("Unknown customer"))
         Assert.True(f.IsDisposed)
@@ -33,9 +29,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub CheckWithoutConnectionSaysSo()
-        Messages.Clear()
-        Using f As New Impxupdater.Form1()
-            f.Show()
+        Using f As Impxupdater.Form1 = Open()
             f.Btn_check.PerformClick()
             Assert.True(Said("Check if there is an available connection."))
             Assert.Equal(0, f.CheckedListBox1.Items.Count)

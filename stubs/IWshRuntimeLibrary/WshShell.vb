@@ -58,9 +58,7 @@ Namespace IWshRuntimeLibrary
 
         Public Property WindowStyle As Integer Implements IWshShortcut.WindowStyle
             Get
-                Dim style As Integer = 1
-                Integer.TryParse(Item("WindowStyle"), style)
-                Return style
+                Return CInt(Val(Item("WindowStyle")))
             End Get
             Set(ByVal value As Integer)
                 Item("WindowStyle") = value.ToString()

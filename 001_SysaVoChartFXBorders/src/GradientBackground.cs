@@ -395,7 +395,7 @@ namespace SysaVo.ChartFX.Borders
                 colorTo = (ambient != null) ? ambient.GetElementColor(ElementColor.Border, colorTo) : System.Drawing.Color.Black;
             }
 
-            if (m_type >= GradientType.Horizontal && m_type <= GradientType.BackwardDiagonal)
+            if (m_type >= GradientType.Horizontal && m_type <= GradientType.ForwardDiagonal)
             {
                 LinearGradientMode mode = LinearGradientMode.Horizontal;
 

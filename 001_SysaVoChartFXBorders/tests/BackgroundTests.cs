@@ -30,23 +30,26 @@ namespace SysaVo.ChartFX.Borders.Tests
 			return g;
 		}
 
+		static bool Red(Color c) { return c.R > 200 && c.B < 55; }
+		static bool Blue(Color c) { return c.B > 200 && c.R < 55; }
+
 		[Fact]
 		public void GradientFillsInEachDirection()
 		{
 			Chart h = Fill(Gradient(GradientType.Horizontal, Color.Red, Color.Blue));
-			Assert.True(h[2, 40].R > 200 && h[97, 40].B > 200);
+			Assert.True(Red(h[2, 40]) && Blue(h[97, 40]));
 			Chart v = Fill(Gradient(GradientType.Vertical, Color.Red, Color.Blue));
-			Assert.True(v[50, 2].R > 200 && v[50, 77].B > 200);
+			Assert.True(Red(v[50, 2]) && Blue(v[50, 77]));
 			Chart f = Fill(Gradient(GradientType.ForwardDiagonal, Color.Red, Color.Blue));
-			Assert.True(f[2, 2].R > 200 && f[97, 77].B > 200);
+			Assert.True(Red(f[2, 2]) && Blue(f[97, 77]));
 			Chart b = Fill(Gradient(GradientType.BackwardDiagonal, Color.Red, Color.Blue));
-			Assert.True(b[97, 2].R > 200 && b[2, 77].B > 200);
+			Assert.True(Red(b[97, 2]) && Blue(b[2, 77]));
 			GradientBackground angled = Gradient(GradientType.Angled, Color.Red, Color.Blue);
 			angled.Angle = 90;
 			Chart a = Fill(angled);
-			Assert.True(a[50, 2].R > 200 && a[50, 77].B > 200);
+			Assert.True(Red(a[50, 2]) && Blue(a[50, 77]));
 			Chart r = Fill(Gradient(GradientType.Radial, Color.Red, Color.Blue));
-			Assert.True(r[50, 40].B > 200 && r[1, 1].R > 200);
+			Assert.True(Blue(r[50, 40]) && Red(r[1, 1]));
 		}
 
 		[Fact]
@@ -73,7 +76,7 @@ namespace SysaVo.ChartFX.Borders.Tests
 			chart.Host.Ambient.Colors[ElementColor.Border] = Color.Blue;
 			chart.Info.paintBar = PaintBarFlags.Negative | PaintBarFlags.Entire;
 			chart.Paint(AdornmentItem.Entire, new Rectangle(0, 0, 100, 80));
-			Assert.True(chart[1, 40].R > 200 && chart[98, 40].B > 200);
+			Assert.True(Red(chart[1, 40]) && Blue(chart[98, 40]));
 
 			using (Bitmap bmp = new Bitmap(100, 80))
 			{

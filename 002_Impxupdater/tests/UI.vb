@@ -19,6 +19,7 @@ Public Module UI
         closer = New Timer With {.Interval = 100}
         AddHandler closer.Tick, AddressOf CloseBoxes
         closer.Start()
+        Directory.CreateDirectory(Documents)
         For Each exe As String In {"IMPXPLORER.exe", "DEC eXPlorer Lite.exe"}
             File.Delete(Path.Combine(ProgramFolder, exe))
         Next

@@ -41,20 +41,25 @@ Public Module Program
 
     Private Sub Serve(ByVal client As TcpClient, ByVal site As String)
         Using client
-            Dim stream As NetworkStream = client.GetStream()
-            Dim reader As New StreamReader(stream, Encoding.ASCII)
-            Dim request_line As String = reader.ReadLine()
-            While reader.ReadLine() <> ""
-            End While
-            Dim status As String = "200 OK"
-            Dim body() As Byte = Answer(site, request_line.Split(" "c)(1))
-            If body Is Nothing Then
-                status = "404 Not Found"
-                body = Encoding.ASCII.GetBytes("Not found")
-            End If
-            Dim head() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
-            stream.Write(head, 0, head.Length)
-            stream.Write(body, 0, body.Length)
+            Try
+                Dim stream As NetworkStream = client.GetStream()
+                Dim reader As New StreamReader(stream, Encoding.ASCII)
+                Dim request_line As String = reader.ReadLine()
+                If request_line Is Nothing Then Return 'connected and closed without a request
+                While reader.ReadLine() <> ""
+                End While
+                Dim status As String = "200 OK"
+                Dim body() As Byte = Answer(site, request_line.Split(" "c)(1))
+                If body Is Nothing Then
+                    status = "404 Not Found"
+                    body = Encoding.ASCII.GetBytes("Not found")
+                End If
+                Dim head() As Byte = Encoding.ASCII.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Length: " & body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                stream.Write(head, 0, head.Length)
+                stream.Write(body, 0, body.Length)
+            Catch ex As IOException
+                'the client went away (a cancelled download): its connection is closed
+            End Try
         End Using
     End Sub
 

@@ -432,11 +432,8 @@ namespace SysaVo.ChartFX.Borders
                 path.AddEllipse(rect);
                 pathbrush = new PathGradientBrush(path);
                 brush = pathbrush;
-                if (m_Factor == null)
-                {
-                    pathbrush.SurroundColors = new Color[1] { colorFrom };
-                    pathbrush.CenterColor = colorTo;
-                }
+                pathbrush.SurroundColors = new Color[1] { colorFrom };
+                pathbrush.CenterColor = colorTo;
                 path.Dispose();
             }
 

@@ -64,6 +64,8 @@ namespace SysaVo.ChartFX.Borders
         {
             m_mode = (ImageMode)pstore.Serialize("Mode", m_mode, ImageMode.Stretch);
             pstore.Serialize("Image", ref m_img, ObjFlags.Arbitrary);
+            if (!bSaving)
+                m_pixelFormat = (m_img == null) ? PixelFormat.Undefined : m_img.PixelFormat;
             pstore.Serialize("BackColor", ref m_backColor, Color.Empty);
         }
 

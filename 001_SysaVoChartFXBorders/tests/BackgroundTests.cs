@@ -65,6 +65,13 @@ namespace SysaVo.ChartFX.Borders.Tests
 			blend.Factor.Add(0f); blend.Factor.Add(0f); blend.Factor.Add(1f);
 			c = Fill(blend);
 			Assert.True(c[45, 40].R > 200);
+
+			// a factor blend weights between the radial's two colors
+			GradientBackground radial = Gradient(GradientType.Radial, Color.Red, Color.Blue);
+			radial.Position.Add(0f); radial.Position.Add(0.5f); radial.Position.Add(1f);
+			radial.Factor.Add(0f); radial.Factor.Add(1f); radial.Factor.Add(1f);
+			c = Fill(radial);
+			Assert.True(Red(c[1, 1]) && Blue(c[50, 40]));
 		}
 
 		[Fact]
@@ -159,7 +166,7 @@ namespace SysaVo.ChartFX.Borders.Tests
 		public void ImageComesFromAFileAndSavesAndLoads()
 		{
 			string file = Path.Combine(Path.GetTempPath(), "background.png");
-			Checker(false).Save(file, ImageFormat.Png);
+			Checker(true).Save(file, ImageFormat.Png);
 			ImageBackground image = new ImageBackground(file);
 			image.Mode = ImageMode.Tile;
 			image.BackColor = Color.Lime;
@@ -170,6 +177,8 @@ namespace SysaVo.ChartFX.Borders.Tests
 			Assert.Equal(ImageMode.Tile, loaded.Mode);
 			Assert.Equal(Color.Lime, loaded.BackColor);
 			Assert.Equal(new Size(20, 10), loaded.Image.Size);
+			Chart c = Fill(loaded);
+			Assert.Equal(Color.Lime.ToArgb(), c[15, 5].ToArgb());
 		}
 
 		[Fact]

@@ -19,10 +19,11 @@ namespace SysaVo.ChartFX
 			int width = (int)type;
 			if (width == 0)
 				return AdornmentFlags.None;
-			using (Pen pen = new Pen(ai.clrExternal.IsEmpty ? Color : ai.clrExternal, width))
+			// one-pixel rings, each covering exactly its rectangle's edge pixels
+			using (Pen pen = new Pen(ai.clrExternal.IsEmpty ? Color : ai.clrExternal, 1))
 			{
-				pen.Alignment = System.Drawing.Drawing2D.PenAlignment.Inset;
-				g.Graphics.DrawRectangle(pen, r);
+				for (int i = 0; i < width; i++)
+					g.Graphics.DrawRectangle(pen, r.X + i, r.Y + i, r.Width - 1 - 2 * i, r.Height - 1 - 2 * i);
 			}
 			r.Inflate(-width, -width);
 			return AdornmentFlags.Painted;

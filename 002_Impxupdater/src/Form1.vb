@@ -327,9 +327,9 @@ Public Class Form1
 
         'Scopo della funzione: controllare la procedura di download da server (inclusa la fase di installazione)
 
-        If e.Cancelled Then
+        If e.Cancelled Or e.Error IsNot Nothing Then
 
-            'L'utente ha interrotto il download
+            'L'utente ha interrotto il download, oppure il download del file non è riuscito
 
             If IO.Directory.Exists(My.Application.Info.DirectoryPath & "\Temp\") Then
                 IO.Directory.Delete(My.Application.Info.DirectoryPath & "\Temp\", True)
@@ -360,6 +360,11 @@ Public Class Form1
 
             'Reimpostazione variabile num_file_updating
             num_file_updating = 1
+
+            'Download non riuscito: nessun file viene installato
+            If e.Error IsNot Nothing Then
+                MessageBox.Show("The download failed: no file has been installed.", "Impxupdater", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
 
         Else
 
@@ -879,7 +884,8 @@ Public Class Form1
                 End If
             Catch
 
-                MessageBox.Show("There aren't available updates", "Impxupdater", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                'L'elenco dei file ricevuto dal server non è leggibile
+                MessageBox.Show("The server doesn't answer.", "Impxupdater", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End Try
 
         Else

@@ -137,6 +137,25 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
+    Public Sub DownloadThatFailsInstallsNothingAndSaysSo()
+        Using site As New Site(), f As Impxupdater.Form1 = Open()
+            site.Add("notes.txt", 10)
+            site.Add("languages/English.lng", 10)
+            Checked(f)
+            'the site loses a listed file before it is downloaded
+            File.Delete(Path.Combine(site.Root, "NewSite/UPDATE/EXPLORER/Belrilin/languages/English.lng"))
+            f.Btn_download.PerformClick()
+            Pump(20, Function() f.Btn_check.Enabled)
+            Assert.True(Said("The download failed"))
+            Assert.False(Said("completed with success"))
+            Assert.False(File.Exists(Path.Combine(ProgramFolder, "notes.txt")))
+            Assert.False(Directory.Exists(Path.Combine(ProgramFolder, "languages")))
+            Assert.False(Directory.Exists(Path.Combine(ProgramFolder, "Temp")))
+            f.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CancelStopsTheDownloadAndTheWindowStaysOpenUntilThen()
         Using site As New Site(), f As Impxupdater.Form1 = Open()
             site.Add("big.dat", 20000000)

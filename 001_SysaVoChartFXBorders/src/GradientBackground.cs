@@ -179,7 +179,7 @@ namespace SysaVo.ChartFX.Borders
                     }
                     else
                     {
-                        items.Add(value);
+                        this[1] = value;
                     }
                 }
             }
@@ -197,7 +197,7 @@ namespace SysaVo.ChartFX.Borders
                 items.Clear();
             }
 
-            public void Add(float value)
+            public void Add(Color value)
             {
                 items.Add(value);
             }
@@ -683,7 +683,7 @@ namespace SysaVo.ChartFX.Borders
             }
             set
             {
-                m_Color.EndColor = value;
+                m_Color.StartColor = value;
             }
         }
 

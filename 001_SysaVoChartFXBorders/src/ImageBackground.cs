@@ -97,6 +97,11 @@ namespace SysaVo.ChartFX.Borders
                 rect = m_areaTo;
             }
 
+            if (m_img == null)
+            {
+                return AdornmentFlags.None;
+            }
+
             Size size = m_img.Size;
             Rectangle rc = new Rectangle();
 
@@ -220,6 +225,7 @@ namespace SysaVo.ChartFX.Borders
 
                             imgAttrs.SetColorMatrix(mat, ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
                             g.Graphics.DrawImage(m_img, new Rectangle(cw, ch, rc.Width, rc.Height), 0, 0, rc.Width, rc.Height, GraphicsUnit.Pixel, imgAttrs);
+                            imgAttrs.Dispose();
                         }
                     }
                     break;

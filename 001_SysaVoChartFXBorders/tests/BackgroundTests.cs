@@ -90,6 +90,13 @@ namespace SysaVo.ChartFX.Borders.Tests
 				using (Graphics gr = Graphics.FromImage(bmp))
 					new GradientBackground(GradientType.Horizontal).Draw(gr, new Rectangle(0, 0, 100, 80), Color.Empty);
 				Assert.True(bmp.GetPixel(1, 40).R > 240 && bmp.GetPixel(98, 40).R < 15);
+
+				// ColorTo set alone is the end color; the start falls back
+				GradientBackground to = new GradientBackground(GradientType.Horizontal);
+				to.ColorTo = Color.Blue;
+				using (Graphics gr = Graphics.FromImage(bmp))
+					to.Draw(gr, new Rectangle(0, 0, 100, 80), Color.Empty);
+				Assert.True(bmp.GetPixel(1, 40).R > 240 && Blue(bmp.GetPixel(98, 40)));
 			}
 		}
 
@@ -150,6 +157,10 @@ namespace SysaVo.ChartFX.Borders.Tests
 			c = Fill(image);
 			Assert.InRange(c[45, 40].R, 92, 112);
 			Assert.Equal(Color.Lime.ToArgb(), c[5, 5].ToArgb());
+
+			// with no image it paints nothing
+			c = Fill(new ImageBackground());
+			Assert.Equal(Color.White.ToArgb(), c[50, 40].ToArgb());
 		}
 
 		[Fact]

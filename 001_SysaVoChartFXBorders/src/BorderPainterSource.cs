@@ -86,6 +86,10 @@ namespace SysaVo.ChartFX.Borders
 
 		public override void Dispose()
 		{
+			if (BorderImages != null)
+				BorderImages.Dispose();
+			if (MaskImages != null)
+				MaskImages.Dispose();
 		}
 
 		/// <summary>

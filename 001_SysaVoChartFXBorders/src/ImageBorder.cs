@@ -226,7 +226,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		}
 		m_b = dib.BuildPainter();
 		m_MbmDib = dib;
-		m_bCache = true;
+		m_bCache = ms_bCache;
 		// restore Color & Host
 		if (!clrSave.IsEmpty) {
 			m_b.FallbackColor = clrSave;
@@ -695,7 +695,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 			dst.X += szLeft.Width;
 			dst.Width = rect.Width + m_MbmDib.TextBounds.Left + m_MbmDib.TextBounds.Width - (szLeft.Width + szRight.Width);
 			dst.Height = m_b.GetSegmentSize(BorderCode.SeparatorHorz).Height;
-			m_b.DrawEdge(ref pi, BorderCode.SeparatorHorz, ref srcRect, ref dst, m_MbmDib.Thickness.Left, true, ref style);
+			m_b.DrawEdge(ref pi, BorderCode.SeparatorHorz, ref srcRect, ref dst, m_MbmDib.Thickness.Top, true, ref style);
 			dst.X = rect.Right - szRight.Width + m_MbmDib.TextBounds.Width;
 			dst.Size = szRight;
 			m_b.DrawCell(ref pi, BorderCode.SeparatorHorzRight, ref srcRect, ref dst, ref style);

@@ -67,6 +67,21 @@ namespace SysaVo.ChartFX.Borders
 			allShapes = newShapes;
 		}
 
+		// releases the set's bitmap and the pieces cut from it; a stock's bitmap is shared and stays
+		public void Dispose()
+		{
+			if (bitmaps != null)
+			{
+				foreach (Bitmap bmp in bitmaps)
+				{
+					if (bmp != null && bmp != bitmap && bmp != maskBitmap)
+						bmp.Dispose();
+				}
+			}
+			if (bitmap != null)
+				bitmap.Dispose();
+		}
+
 		public ImageSlice this[BorderCode shape]
 		{
 			get

@@ -46,13 +46,13 @@ namespace SysaVo.ChartFX.Borders
 			int delta;
 			if (res.Thickness.Top > 0)
 			{
-				delta = rangeSize.Width - GetSegmentSize(BorderCode.LeftTop).Width - GetSegmentSize(BorderCode.RightTop).Width;
+				delta = rangeSize.Width - GetSegmentSize(BorderCode.OuterTopLeft).Width - GetSegmentSize(BorderCode.OuterTopRight).Width;
 				rangeSize.Width -= delta % res.Thickness.Top;
 			}
 
 			if (res.Thickness.Left > 0)
 			{
-				delta = rangeSize.Height - GetSegmentSize(BorderCode.LeftTop).Height - GetSegmentSize(BorderCode.LeftBottom).Height;
+				delta = rangeSize.Height - GetSegmentSize(BorderCode.OuterTopLeft).Height - GetSegmentSize(BorderCode.OuterBottomLeft).Height;
 				rangeSize.Height -= delta % res.Thickness.Left;
 			}
 		}

@@ -43,13 +43,13 @@ namespace SysaVo.ChartFX.Borders
 			}
 
 			if (Thickness.Left != 0)
-				SliceSegment(BorderCode.Left_Middle);
+				SliceSegment(BorderCode.OuterLeft);
 			if (Thickness.Right != 0)
-				SliceSegment(BorderCode.Right_Middle);
+				SliceSegment(BorderCode.OuterRight);
 			if (Thickness.Top != 0)
-				SliceSegment(BorderCode.Top_Middle);
+				SliceSegment(BorderCode.OuterTop);
 			if (Thickness.Bottom != 0)
-				SliceSegment(BorderCode.Bottom_Middle);
+				SliceSegment(BorderCode.OuterBottom);
 		}
 
 		private void SliceSegment(BorderCode shape)

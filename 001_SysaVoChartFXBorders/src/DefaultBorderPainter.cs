@@ -171,10 +171,10 @@ namespace SysaVo.ChartFX.Borders
 			ImageAttributes imgAttr = CreateAttributes(pi.adornmentInfo.clrExternal);
 
 			Graphics g = pi.gx.Graphics;
-			DrawAttrib(g, BorderCode.InnerLeftTop, new Point(0, 0), imgAttr);
-			DrawAttrib(g, BorderCode.InnerRightTop, new Point(rLogicalShift.Right, 0), imgAttr);
-			DrawAttrib(g, BorderCode.InnerLeftBottom, new Point(0, rLogicalShift.Bottom), imgAttr);
-			DrawAttrib(g, BorderCode.InnerRightBottom, new Point(rLogicalShift.Right, rLogicalShift.Bottom), imgAttr);
+			DrawAttrib(g, BorderCode.InnerTopLeft, new Point(0, 0), imgAttr);
+			DrawAttrib(g, BorderCode.InnerTopRight, new Point(rLogicalShift.Right, 0), imgAttr);
+			DrawAttrib(g, BorderCode.InnerBottomLeft, new Point(0, rLogicalShift.Bottom), imgAttr);
+			DrawAttrib(g, BorderCode.InnerBottomRight, new Point(rLogicalShift.Right, rLogicalShift.Bottom), imgAttr);
 
 			imgAttr.Dispose();
 		}
@@ -214,24 +214,24 @@ namespace SysaVo.ChartFX.Borders
 			switch (state)
 			{
 				case BorderCode.TopInfluence:
-					first = BorderCode.LeftTop;
-					second = BorderCode.RightTop;
+					first = BorderCode.OuterTopLeft;
+					second = BorderCode.OuterTopRight;
 					break;
 				case BorderCode.MiddleInfluence:
-					first = BorderCode.Left_Middle;
-					second = BorderCode.Right_Middle;
+					first = BorderCode.OuterLeft;
+					second = BorderCode.OuterRight;
 					break;
 				case BorderCode.BottomInfluence:
-					first = BorderCode.LeftBottom;
-					second = BorderCode.RightBottom;
+					first = BorderCode.OuterBottomLeft;
+					second = BorderCode.OuterBottomRight;
 					break;
 				case BorderCode.LeftInfluence:
-					first = BorderCode.LeftTop;
-					second = BorderCode.LeftBottom;
+					first = BorderCode.OuterTopLeft;
+					second = BorderCode.OuterBottomLeft;
 					break;
 				case BorderCode.RightInfluence:
-					first = BorderCode.RightTop;
-					second = BorderCode.RightBottom;
+					first = BorderCode.OuterTopRight;
+					second = BorderCode.OuterBottomRight;
 					break;
 				default:
 					return new Size(0, 0);

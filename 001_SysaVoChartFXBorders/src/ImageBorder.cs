@@ -253,7 +253,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		Size szM = m_b.GetSegmentSize(m);
 		Size szCh = m_b.GetSegmentSize(ch);
 		Size szC = m_b.GetSegmentSize(c);
-		bool shiftRight = (m & BorderCode.BottomSide) != 0;
+		bool shiftRight = (m & BorderCode.BottomInfluence) != 0;
 
 		int widthC = szM.Width;
 		int heightC = szM.Height;
@@ -326,12 +326,12 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		Size szM = m_b.GetSegmentSize(m);
 		if (dstRect.Height > 0) {
 			Rectangle srcRect = new Rectangle(0, nAccumSize, szM.Width, szM.Height);
-			if (m == BorderCode.Left) {
+			if (m == BorderCode.OuterLeft) {
 				widthY = m_MbmDib.Thickness.Left;
 			} else {
 				widthY = m_MbmDib.Thickness.Width;
 			}
-			if ((m & BorderCode.RightSide) != 0) {
+			if ((m & BorderCode.RightInfluence) != 0) {
 				dstRect.X -= szM.Width;
 			}
 			dstRect.Width = szM.Width;
@@ -560,14 +560,14 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		style.Width = rect.Top;
 		style.PrimaryColor = ai.clrBack;
 		style.SecondaryColor = ai.clrExternal;
-		style.TopLeftCode = BorderCode.TopLeft;
-		style.TopCode = BorderCode.Top;
-		style.TopRightCode = BorderCode.TopRight;
-		style.RightCode = BorderCode.BottomLeft;
-		style.BottomRightCode = BorderCode.Bottom;
-		style.BottomCode = BorderCode.BottomRight;
-		style.BottomLeftCode = BorderCode.Left;
-		style.LeftCode = BorderCode.Right;
+		style.TopLeftCode = BorderCode.OuterTopLeft;
+		style.TopCode = BorderCode.OuterTop;
+		style.TopRightCode = BorderCode.OuterTopRight;
+		style.RightCode = BorderCode.OuterBottomLeft;
+		style.BottomRightCode = BorderCode.OuterBottom;
+		style.BottomCode = BorderCode.OuterBottomRight;
+		style.BottomLeftCode = BorderCode.OuterLeft;
+		style.LeftCode = BorderCode.OuterRight;
 		DrawFrame(ref pi, ref rect, ref style);
 		if (bDrawElements && ai.host != null && m_MbmDib.Elements != null) {
 			foreach (AdornmentElementEntry entry in m_MbmDib.Elements) {

@@ -71,13 +71,13 @@ namespace SysaVo.ChartFX.Borders.Tests
 			// a border with edges that tile by their thickness: its mask's edge pieces are sliced, the rest stay shared
 			ImageBorder border = new ImageBorder(BorderTests.UserBorder("CornerMask, MaskScale", 2));
 			ImageSet mask = ((BorderPainterSource)typeof(ImageBorder).GetField("m_MbmDib", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(border)).MaskImages;
-			Assert.Equal(new Rectangle(0, 0, 8, 3), mask[BorderCode.Top].Bounds);
-			Assert.Equal(new Size(16, 3), mask[BorderCode.Top].Image.Size);
-			Assert.Equal(new Rectangle(0, 0, 3, 8), mask[BorderCode.Left].Bounds);
-			Assert.Equal(new Size(3, 16), mask[BorderCode.Left].Image.Size);
-			Assert.Equal(new Rectangle(0, 0, 3, 3), mask[BorderCode.TopLeft].Bounds);
-			Assert.Equal(new Size(14, 14), mask[BorderCode.TopLeft].Image.Size);
-			Assert.Equal(Color.White.ToArgb(), mask[BorderCode.Top].Image.GetPixel(12, 1).ToArgb());
+			Assert.Equal(new Rectangle(0, 0, 8, 3), mask[BorderCode.OuterTop].Bounds);
+			Assert.Equal(new Size(16, 3), mask[BorderCode.OuterTop].Image.Size);
+			Assert.Equal(new Rectangle(0, 0, 3, 8), mask[BorderCode.OuterLeft].Bounds);
+			Assert.Equal(new Size(3, 16), mask[BorderCode.OuterLeft].Image.Size);
+			Assert.Equal(new Rectangle(0, 0, 3, 3), mask[BorderCode.OuterTopLeft].Bounds);
+			Assert.Equal(new Size(14, 14), mask[BorderCode.OuterTopLeft].Image.Size);
+			Assert.Equal(Color.White.ToArgb(), mask[BorderCode.OuterTop].Image.GetPixel(12, 1).ToArgb());
 		}
 
 		[Fact]

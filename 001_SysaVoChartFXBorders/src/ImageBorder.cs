@@ -249,98 +249,98 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		gx.Graphics = null;
 	}
 
-	private void DrawRow(ref PaintInfo pi, ref Rectangle r, ref BorderStyle rect, BorderCode m, BorderCode ch, BorderCode c, out int nLeft, out int nRight) {
-		Size szM = m_b.GetSegmentSize(m);
-		Size szCh = m_b.GetSegmentSize(ch);
-		Size szC = m_b.GetSegmentSize(c);
-		bool shiftRight = (m & BorderCode.BottomInfluence) != 0;
+	private void DrawRow(ref PaintInfo pi, ref Rectangle r, ref BorderStyle style, BorderCode left, BorderCode middle, BorderCode right, out int nLeft, out int nRight) {
+		Size szLeft = m_b.GetSegmentSize(left);
+		Size szMiddle = m_b.GetSegmentSize(middle);
+		Size szRight = m_b.GetSegmentSize(right);
+		bool bottom = (left & BorderCode.BottomInfluence) != 0;
 
-		int widthC = szM.Width;
-		int heightC = szM.Height;
+		int leftWidth = szLeft.Width;
+		int rowHeight = szLeft.Height;
 
-		int nTailY = rect.Width;
-		Rectangle srcRect = new Rectangle(0, rect.Height, widthC, heightC);
-		Rectangle dstColRect = new Rectangle(r.Left, nTailY, widthC, heightC);
+		int rowY = style.RowY;
+		Rectangle srcRect = new Rectangle(0, style.SourceY, leftWidth, rowHeight);
+		Rectangle dstRect = new Rectangle(r.Left, rowY, leftWidth, rowHeight);
 
-		int nRectBottom = rect.Margin3;
+		int nRectBottom = style.TopMargin;
 		Bitmap bmp = null;
 		IGraphicsEx g2 = null;
-		Point ptUnmirrored = dstColRect.Location;
+		Point ptDst = dstRect.Location;
 
 		if ((pi.paintBar & PaintBarFlags.BorderLayout) != 0) {
-			heightC = Math.Max(Math.Max(szM.Height, szCh.Height), szC.Height);
-			bmp = new Bitmap(r.Width, heightC);
+			rowHeight = Math.Max(Math.Max(szLeft.Height, szMiddle.Height), szRight.Height);
+			bmp = new Bitmap(r.Width, rowHeight);
 			g2 = pi.gx;
 			Graphics gBmp = Graphics.FromImage(bmp);
 			pi.gx = new GraphicsEx(gBmp);
-			dstColRect.X = 0;
-			dstColRect.Y = 0;
-			nTailY = heightC;
+			dstRect.X = 0;
+			dstRect.Y = 0;
+			rowY = rowHeight;
 			nRectBottom = 0;
 		}
 
-		if (shiftRight) {
-			dstColRect.Y = Math.Max(nTailY - szM.Height, nRectBottom);
+		if (bottom) {
+			dstRect.Y = Math.Max(rowY - szLeft.Height, nRectBottom);
 		}
 
-		m_b.DrawCell(ref pi, m, ref srcRect, ref dstColRect, ref rect);
-		srcRect.Offset(widthC, 0);
-		dstColRect.Offset(widthC, 0);
+		m_b.DrawCell(ref pi, left, ref srcRect, ref dstRect, ref style);
+		srcRect.Offset(leftWidth, 0);
+		dstRect.Offset(leftWidth, 0);
 
-		dstColRect.Width = r.Width - widthC - szC.Width;
-		dstColRect.Height = szCh.Height;
-		if (shiftRight) {
-			dstColRect.Y = Math.Max(nTailY - szCh.Height, nRectBottom);
+		dstRect.Width = r.Width - leftWidth - szRight.Width;
+		dstRect.Height = szMiddle.Height;
+		if (bottom) {
+			dstRect.Y = Math.Max(rowY - szMiddle.Height, nRectBottom);
 		}
 
-		m_b.DrawEdge(ref pi, ch, ref srcRect, ref dstColRect, shiftRight ?
-			m_MbmDib.Thickness.Height : m_MbmDib.Thickness.Top, true, ref rect);
-		srcRect.Offset(widthC, 0);
-		dstColRect.X = dstColRect.Right;
-		dstColRect.Size = szC;
-		if (shiftRight) {
-			dstColRect.Y = Math.Max(nTailY - szC.Height, nRectBottom);
+		m_b.DrawEdge(ref pi, middle, ref srcRect, ref dstRect, bottom ?
+			m_MbmDib.Thickness.Height : m_MbmDib.Thickness.Top, true, ref style);
+		srcRect.Offset(leftWidth, 0);
+		dstRect.X = dstRect.Right;
+		dstRect.Size = szRight;
+		if (bottom) {
+			dstRect.Y = Math.Max(rowY - szRight.Height, nRectBottom);
 		}
 
-		m_b.DrawCell(ref pi, c, ref srcRect, ref dstColRect, ref rect);
+		m_b.DrawCell(ref pi, right, ref srcRect, ref dstRect, ref style);
 
-		nLeft = heightC;
-		nRight = szC.Height;
-		if ((rect.Option & BorderOption.FillBack) != 0) {
-			rect.Margin1 = Math.Max(rect.Margin1, widthC);
-			rect.Margin2 = Math.Max(rect.Margin2, szC.Width);
+		nLeft = rowHeight;
+		nRight = szRight.Height;
+		if ((style.Option & BorderOption.FillBack) != 0) {
+			style.LeftMargin = Math.Max(style.LeftMargin, leftWidth);
+			style.RightMargin = Math.Max(style.RightMargin, szRight.Width);
 		}
 		if (bmp != null) {
-			if (shiftRight) {
-				ptUnmirrored.Y -= heightC;
+			if (bottom) {
+				ptDst.Y -= rowHeight;
 			}
-			g2.Graphics.DrawImageUnscaled(bmp, ptUnmirrored);
+			g2.Graphics.DrawImageUnscaled(bmp, ptDst);
 			pi.gx.Dispose();
 			pi.gx = g2;
 			bmp.Dispose();
 		}
 	}
 
-	private int DrawColumn(ref PaintInfo pi, ref Rectangle dstRect, int nAccumSize, BorderCode m, ref BorderStyle rect) {
-		int widthY, w;
-		Size szM = m_b.GetSegmentSize(m);
+	private int DrawColumn(ref PaintInfo pi, ref Rectangle dstRect, int nAccumSize, BorderCode code, ref BorderStyle style) {
+		int thickness;
+		Size sz = m_b.GetSegmentSize(code);
 		if (dstRect.Height > 0) {
-			Rectangle srcRect = new Rectangle(0, nAccumSize, szM.Width, szM.Height);
-			if (m == BorderCode.OuterLeft) {
-				widthY = m_MbmDib.Thickness.Left;
+			Rectangle srcRect = new Rectangle(0, nAccumSize, sz.Width, sz.Height);
+			if (code == BorderCode.OuterLeft) {
+				thickness = m_MbmDib.Thickness.Left;
 			} else {
-				widthY = m_MbmDib.Thickness.Width;
+				thickness = m_MbmDib.Thickness.Width;
 			}
-			if ((m & BorderCode.RightInfluence) != 0) {
-				dstRect.X -= szM.Width;
+			if ((code & BorderCode.RightInfluence) != 0) {
+				dstRect.X -= sz.Width;
 			}
-			dstRect.Width = szM.Width;
+			dstRect.Width = sz.Width;
 
 			Bitmap bmp = null;
 			IGraphicsEx g2 = null;
 			Point ptDst = dstRect.Location;
 			if ((pi.paintBar & PaintBarFlags.BorderLayout) != 0) {
-				bmp = new Bitmap(szM.Width, dstRect.Height);
+				bmp = new Bitmap(sz.Width, dstRect.Height);
 				g2 = pi.gx;
 				Graphics gBmp = Graphics.FromImage(bmp);
 				pi.gx = new GraphicsEx(gBmp);
@@ -348,7 +348,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 				dstRect.Y = 0;
 			}
 
-			m_b.DrawEdge(ref pi, m, ref srcRect, ref dstRect, widthY, false, ref rect);
+			m_b.DrawEdge(ref pi, code, ref srcRect, ref dstRect, thickness, false, ref style);
 
 			if (g2 != null) {
 				g2.Graphics.DrawImageUnscaled(bmp, ptDst);
@@ -357,8 +357,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 				bmp.Dispose();
 			}
 		}
-		w = szM.Height;
-		return w;
+		return sz.Height;
 	}
 
 	#region IAdornment Members
@@ -487,20 +486,20 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		Rectangle rc = new Rectangle(0, 0, 0, 0);
 		m_b.AdjustSize(ref r, m_MbmDib);
 		DrawRow(ref pi, ref r, ref style, style.TopLeftCode, style.TopCode, style.TopRightCode, out nLeft, out nRight);
-		style.Margin3 = Math.Max(nLeft, nRight);
+		style.TopMargin = Math.Max(nLeft, nRight);
 		rc.X = r.Left;
 		rc.Y = r.Top + nLeft;
-		rc.Height = r.Height - (nLeft + m_b.GetSegmentSize(style.RightCode).Height);
-		nLeftCol = DrawColumn(ref pi, ref rc, nLeft, style.BottomLeftCode, ref style);
+		rc.Height = r.Height - (nLeft + m_b.GetSegmentSize(style.BottomLeftCode).Height);
+		nLeftCol = DrawColumn(ref pi, ref rc, nLeft, style.LeftCode, ref style);
 		rc.X = r.Right;
 		rc.Y = r.Top + nRight;
-		rc.Height = r.Height - (nRight + m_b.GetSegmentSize(style.BottomCode).Height);
-		DrawColumn(ref pi, ref rc, nLeft, style.LeftCode, ref style);
+		rc.Height = r.Height - (nRight + m_b.GetSegmentSize(style.BottomRightCode).Height);
+		DrawColumn(ref pi, ref rc, nLeft, style.RightCode, ref style);
 		nLeft += nLeftCol;
-		style.Height = nLeft;
-		style.Width = r.Bottom;
-		DrawRow(ref pi, ref r, ref style, style.RightCode, style.BottomRightCode, style.BottomCode, out nLeft, out nRight);
-		style.Margin4 = Math.Max(nLeft, nRight);
+		style.SourceY = nLeft;
+		style.RowY = r.Bottom;
+		DrawRow(ref pi, ref r, ref style, style.BottomLeftCode, style.BottomCode, style.BottomRightCode, out nLeft, out nRight);
+		style.BottomMargin = Math.Max(nLeft, nRight);
 	}
 
 	private void DrawSurface(ref AdornmentInfo ai, ref PaintInfo pi, ref Rectangle rect, bool bDrawElements) {
@@ -556,18 +555,18 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		BorderStyle style;
 		style = default(BorderStyle);
 		style.Option = BorderOption.None;
-		style.Height = 0;
-		style.Width = rect.Top;
+		style.SourceY = 0;
+		style.RowY = rect.Top;
 		style.PrimaryColor = ai.clrBack;
 		style.SecondaryColor = ai.clrExternal;
 		style.TopLeftCode = BorderCode.OuterTopLeft;
 		style.TopCode = BorderCode.OuterTop;
 		style.TopRightCode = BorderCode.OuterTopRight;
-		style.RightCode = BorderCode.OuterBottomLeft;
-		style.BottomRightCode = BorderCode.OuterBottom;
-		style.BottomCode = BorderCode.OuterBottomRight;
-		style.BottomLeftCode = BorderCode.OuterLeft;
-		style.LeftCode = BorderCode.OuterRight;
+		style.BottomLeftCode = BorderCode.OuterBottomLeft;
+		style.BottomCode = BorderCode.OuterBottom;
+		style.BottomRightCode = BorderCode.OuterBottomRight;
+		style.LeftCode = BorderCode.OuterLeft;
+		style.RightCode = BorderCode.OuterRight;
 		DrawFrame(ref pi, ref rect, ref style);
 		if (bDrawElements && ai.host != null && m_MbmDib.Elements != null) {
 			foreach (AdornmentElementEntry entry in m_MbmDib.Elements) {
@@ -735,18 +734,18 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		if (ai.clrBack != ai.clrExternal && ai.clrBack != Color.Transparent) {
 			style.Option = style.Option | BorderOption.FillBack;
 		}
-		style.Height = 0;
-		style.Width = rect.Top;
+		style.SourceY = 0;
+		style.RowY = rect.Top;
 		style.PrimaryColor = ai.clrBack;
 		style.SecondaryColor = ai.clrExternal;
 		style.TopLeftCode = BorderCode.InnerTopLeft;
 		style.TopCode = top;
 		style.TopRightCode = BorderCode.InnerTopRight;
-		style.RightCode = BorderCode.InnerBottomLeft;
-		style.BottomRightCode = bottom;
-		style.BottomCode = BorderCode.InnerBottomRight;
-		style.BottomLeftCode = left;
-		style.LeftCode = right;
+		style.BottomLeftCode = BorderCode.InnerBottomLeft;
+		style.BottomCode = bottom;
+		style.BottomRightCode = BorderCode.InnerBottomRight;
+		style.LeftCode = left;
+		style.RightCode = right;
 		if ((style.Option & BorderOption.FillBack) != 0) {
 			Rectangle[] rects = m_b.ComputeRects(m_MbmDib.Segments, rect);
 			if (rects != null) {

@@ -120,24 +120,24 @@ namespace SysaVo.ChartFX.Borders
 
 	internal struct BorderStyle
 	{
-		public int Width;
-		public int Height;
+		public int RowY;
+		public int SourceY;
 		public BorderCode TopLeftCode;
 		public BorderCode TopCode;
 		public BorderCode TopRightCode;
-		public BorderCode RightCode;
-		public BorderCode BottomRightCode;
-		public BorderCode BottomCode;
 		public BorderCode BottomLeftCode;
+		public BorderCode BottomCode;
+		public BorderCode BottomRightCode;
 		public BorderCode LeftCode;
+		public BorderCode RightCode;
 		public BorderOption Option;
 		public Color PrimaryColor;
 		public Color SecondaryColor;
 		public bool IsVisible;
-		public int Margin1;
-		public int Margin2;
-		public int Margin3;
-		public int Margin4;
+		public int LeftMargin;
+		public int RightMargin;
+		public int TopMargin;
+		public int BottomMargin;
 	}
 	#endregion
 

@@ -74,7 +74,7 @@ namespace SysaVo.ChartFX.Borders
 
 		private static void LoadStock()
 		{
-			IBorderSource source = new ResourceBorderSource("Res.", "Stock");
+			IBorderSource source = new ResourceBorderSource(ResourceBorderSource.ResourcePrefix, "Stock");
 			if (source.OpenData("Stock.txt"))
 			{
 				roundStock = new StockImageSet(source, "Round");

@@ -23,12 +23,12 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	internal const string MaskFileName = "mask01.bmp";
 	internal const string MaskExtFileName = "maskExt01.bmp";
 
-	private BorderPainter m_b;
-	private BorderBase m_MbmDib;
+	private BorderPainter m_painter;
+	private BorderBase m_source;
 	private bool m_bCache;
 	private ImageBorderType m_Type;
 	private IAdornmentHost m_host;
-	private int m_type;
+	private int m_slotIndex;
 	private static BorderSlot[] ms_map;
 	private static bool ms_bCache;
 
@@ -55,24 +55,24 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		for (int i = 0; i < count; i++) {
 			ms_map[i].BorderType = (ImageBorderType)i;
 		}
-		ms_map[3].BorderType = ImageBorderType.Arch;
-		ms_map[4].BorderType = ImageBorderType.Arch;
-		ms_map[5].BorderType = ImageBorderType.Arch;
-		ms_map[7].BorderType = ImageBorderType.Solid;
-		ms_map[8].BorderType = ImageBorderType.Solid;
-		ms_map[9].BorderType = ImageBorderType.Solid;
-		ms_map[10].BorderType = ImageBorderType.Solid;
-		ms_map[11].BorderType = ImageBorderType.Solid;
-		ms_map[12].BorderType = ImageBorderType.Solid;
-		ms_map[13].BorderType = ImageBorderType.Solid;
-		ms_map[17].BorderType = ImageBorderType.Rounded;
-		ms_map[18].BorderType = ImageBorderType.Rounded;
-		ms_map[19].BorderType = ImageBorderType.Rounded;
+		ms_map[(int)ImageBorderType.ArchThick].BorderType = ImageBorderType.Arch;
+		ms_map[(int)ImageBorderType.ArchStroke].BorderType = ImageBorderType.Arch;
+		ms_map[(int)ImageBorderType.ArchStrokeThick].BorderType = ImageBorderType.Arch;
+		ms_map[(int)ImageBorderType.SolidRivet].BorderType = ImageBorderType.Solid;
+		ms_map[(int)ImageBorderType.SolidLines].BorderType = ImageBorderType.Solid;
+		ms_map[(int)ImageBorderType.SolidLinesRivet].BorderType = ImageBorderType.Solid;
+		ms_map[(int)ImageBorderType.Open].BorderType = ImageBorderType.Solid;
+		ms_map[(int)ImageBorderType.OpenRivet].BorderType = ImageBorderType.Solid;
+		ms_map[(int)ImageBorderType.OpenLines].BorderType = ImageBorderType.Solid;
+		ms_map[(int)ImageBorderType.OpenLinesRivet].BorderType = ImageBorderType.Solid;
+		ms_map[(int)ImageBorderType.RoundedCaption].BorderType = ImageBorderType.Rounded;
+		ms_map[(int)ImageBorderType.RoundedShadow].BorderType = ImageBorderType.Rounded;
+		ms_map[(int)ImageBorderType.RoundedCaptionShadow].BorderType = ImageBorderType.Rounded;
 	}
 
 	void IPersistable.Serialize(bool bSave, IPersistBase sp) {
-		m_Type = (ImageBorderType)sp.Serialize("Type", (Enum)m_Type, (Enum)ImageBorderType.Emboss);
-		sp.Serialize("Color", ref m_b.FallbackColor, Color.Empty);
+		m_Type = (ImageBorderType)sp.Serialize("Type", m_Type, ImageBorderType.Emboss);
+		sp.Serialize("Color", ref m_painter.FallbackColor, Color.Empty);
 		if (!bSave) {
 			SetType(m_Type, true);
 		}
@@ -87,12 +87,12 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	public ImageBorder(ImageBorderType type, Color color) {
 		SetType(type, false);
 		if (!color.IsEmpty) {
-			m_b.Color = color;
+			m_painter.Color = color;
 		}
 	}
 
 	public ImageBorder(string fileName) {
-		m_type = -1;
+		m_slotIndex = -1;
 		BorderBase dib = null;
 		string ext = Path.GetExtension(fileName).ToLower(CultureInfo.CurrentCulture);
 		m_bCache = false;
@@ -103,8 +103,8 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 			source.Dispose();
 		}
 		if (dib != null) {
-			m_b = dib.BuildPainter();
-			m_MbmDib = dib;
+			m_painter = dib.BuildPainter();
+			m_source = dib;
 			return;
 		}
 		throw new Exception();
@@ -126,10 +126,10 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	[SfxDescription("ImageBorder.Color")]
 	public Color Color {
 		get {
-			return m_b.Color;
+			return m_painter.Color;
 		}
 		set {
-			m_b.Color = value;
+			m_painter.Color = value;
 			if (m_host != null) {
 				m_host.OnAdornmentDirty(false, false);
 			}
@@ -156,7 +156,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 
 	[EditorBrowsable(EditorBrowsableState.Never)]
 	public bool ShouldSerializeColor() {
-		return !m_b.FallbackColor.IsEmpty;
+		return !m_painter.FallbackColor.IsEmpty;
 	}
 
 	// undocumented, for Windows Forms Designer only
@@ -173,9 +173,9 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	#region IDisposable Members
 
 	void IDisposable.Dispose() {
-		m_b.Dispose();
+		m_painter.Dispose();
 		if (!m_bCache) {
-			m_MbmDib.Dispose();
+			m_source.Dispose();
 		}
 	}
 
@@ -183,14 +183,14 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 
 	private void SetType(ImageBorderType type, bool bDispose) {
 		string typeKey;
-		int type_ = (int)type;
+		int index = (int)type;
 		BorderBase dib;
 		// note we save Color & Host and restore them after creation
 		Color clrSave = Color.Empty;
 		IFrameAmbient ambientSave = null;
-		if (m_b != null) {
-			clrSave = m_b.FallbackColor;
-			ambientSave = m_b.FrameAmbient;
+		if (m_painter != null) {
+			clrSave = m_painter.FallbackColor;
+			ambientSave = m_painter.FrameAmbient;
 		}
 		// dispose the stuff created for the previous material
 		if (bDispose) {
@@ -198,51 +198,46 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		}
 		// recreate for the new material
 		m_Type = type;
-		m_type = type_;
-		BorderSlot slot = ms_map[type_];
+		m_slotIndex = index;
+		BorderSlot slot = ms_map[index];
 		if (slot.Source != null) {
 			dib = slot.Source;
 		} else {
-			typeKey = ((Enum)type).ToString(CultureInfo.InvariantCulture);
-			bool bGreatScott = true;
-			ImageBorderType dibbase = slot.BorderType;
-			IBorderSource dibRes = new ResourceBorderSource("Res.", dibbase.ToString());
+			typeKey = type.ToString(CultureInfo.InvariantCulture);
+			ImageBorderType baseType = slot.BorderType;
+			IBorderSource dibRes = new ResourceBorderSource(ResourceBorderSource.ResourcePrefix, baseType.ToString());
 			IBorderSource dibDefault = dibRes;
-			if (bGreatScott) {
-				string str;
-				BorderBase.ReadFlags(dibRes, "border.txt", out str);
-				if (str != null && str.Length > 0) {
-					dibDefault = BorderHelper.ResolveSource(dibRes, str);
-				}
+			string str;
+			BorderBase.ReadFlags(dibRes, "border.txt", out str);
+			if (str != null && str.Length > 0) {
+				dibDefault = BorderHelper.ResolveSource(dibRes, str);
 			}
 			dib = new BorderPainterSource(dibDefault, null, dibRes, typeKey, null, null);
 			if (ms_bCache) {
-				ms_map[type_].Attach(dib);
+				ms_map[index].Attach(dib);
 			}
 			dibRes.Dispose();
 			if (dibDefault != dibRes) {
 				dibDefault.Dispose();
 			}
 		}
-		m_b = dib.BuildPainter();
-		m_MbmDib = dib;
+		m_painter = dib.BuildPainter();
+		m_source = dib;
 		m_bCache = ms_bCache;
 		// restore Color & Host
 		if (!clrSave.IsEmpty) {
-			m_b.FallbackColor = clrSave;
+			m_painter.FallbackColor = clrSave;
 		}
-		m_b.FrameAmbient = ambientSave;
+		m_painter.FrameAmbient = ambientSave;
 		UpdateShadowColor();
 	}
 
 	public void Draw(Graphics g, Rectangle r, Color clrExternal) {
 		GraphicsEx gx = new GraphicsEx(g);
-		AdornmentInfo ai;
-		ai = default(AdornmentInfo);
+		AdornmentInfo ai = default(AdornmentInfo);
 		ai.bNoBack = true;
 		ai.clrExternal = clrExternal;
-		PaintInfo pi;
-		pi = default(PaintInfo);
+		PaintInfo pi = default(PaintInfo);
 		pi.adornment = this;
 		pi.gx = gx;
 		((IAdornment)this).Draw(AdornmentItem.Surface, gx, ref r, ref ai, ref pi);
@@ -250,9 +245,9 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	}
 
 	private void DrawRow(ref PaintInfo pi, ref Rectangle r, ref BorderStyle style, BorderCode left, BorderCode middle, BorderCode right, out int nLeft, out int nRight) {
-		Size szLeft = m_b.GetSegmentSize(left);
-		Size szMiddle = m_b.GetSegmentSize(middle);
-		Size szRight = m_b.GetSegmentSize(right);
+		Size szLeft = m_painter.GetSegmentSize(left);
+		Size szMiddle = m_painter.GetSegmentSize(middle);
+		Size szRight = m_painter.GetSegmentSize(right);
 		bool bottom = (left & BorderCode.BottomInfluence) != 0;
 
 		int leftWidth = szLeft.Width;
@@ -283,7 +278,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 			dstRect.Y = Math.Max(rowY - szLeft.Height, nRectBottom);
 		}
 
-		m_b.DrawCell(ref pi, left, ref srcRect, ref dstRect, ref style);
+		m_painter.DrawCell(ref pi, left, ref srcRect, ref dstRect, ref style);
 		srcRect.Offset(leftWidth, 0);
 		dstRect.Offset(leftWidth, 0);
 
@@ -293,8 +288,8 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 			dstRect.Y = Math.Max(rowY - szMiddle.Height, nRectBottom);
 		}
 
-		m_b.DrawEdge(ref pi, middle, ref srcRect, ref dstRect, bottom ?
-			m_MbmDib.Thickness.Height : m_MbmDib.Thickness.Top, true, ref style);
+		m_painter.DrawEdge(ref pi, middle, ref srcRect, ref dstRect, bottom ?
+			m_source.Thickness.Height : m_source.Thickness.Top, true, ref style);
 		srcRect.Offset(leftWidth, 0);
 		dstRect.X = dstRect.Right;
 		dstRect.Size = szRight;
@@ -302,7 +297,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 			dstRect.Y = Math.Max(rowY - szRight.Height, nRectBottom);
 		}
 
-		m_b.DrawCell(ref pi, right, ref srcRect, ref dstRect, ref style);
+		m_painter.DrawCell(ref pi, right, ref srcRect, ref dstRect, ref style);
 
 		nLeft = rowHeight;
 		nRight = szRight.Height;
@@ -323,13 +318,13 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 
 	private int DrawColumn(ref PaintInfo pi, ref Rectangle dstRect, int nAccumSize, BorderCode code, ref BorderStyle style) {
 		int thickness;
-		Size sz = m_b.GetSegmentSize(code);
+		Size sz = m_painter.GetSegmentSize(code);
 		if (dstRect.Height > 0) {
 			Rectangle srcRect = new Rectangle(0, nAccumSize, sz.Width, sz.Height);
 			if (code == BorderCode.OuterLeft) {
-				thickness = m_MbmDib.Thickness.Left;
+				thickness = m_source.Thickness.Left;
 			} else {
-				thickness = m_MbmDib.Thickness.Width;
+				thickness = m_source.Thickness.Width;
 			}
 			if ((code & BorderCode.RightInfluence) != 0) {
 				dstRect.X -= sz.Width;
@@ -348,7 +343,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 				dstRect.Y = 0;
 			}
 
-			m_b.DrawEdge(ref pi, code, ref srcRect, ref dstRect, thickness, false, ref style);
+			m_painter.DrawEdge(ref pi, code, ref srcRect, ref dstRect, thickness, false, ref style);
 
 			if (g2 != null) {
 				g2.Graphics.DrawImageUnscaled(bmp, ptDst);
@@ -368,8 +363,8 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		g.Smooth = SmoothFlags.None;
 		// serializes access to a cached border shared between instances
 		Mutex mtx = null;
-		if (ms_bCache && m_type != -1) {
-			mtx = ms_map[m_type].Guard;
+		if (ms_bCache && m_slotIndex != -1) {
+			mtx = ms_map[m_slotIndex].Guard;
 			if (mtx != null) {
 				mtx.WaitOne();
 			}
@@ -383,7 +378,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 					DrawInternalPart(ref pi, ref rect, (InternalBorder)ai.nParam, ref ai);
 					break;
 				case AdornmentItem.InternalRect:
-					if ((m_MbmDib.Flags & PainterFlags.InternalRect) != 0) {
+					if ((m_source.Flags & PainterFlags.InternalRect) != 0) {
 						DrawInternalRect(ref pi, ref rect, ref ai);
 					}
 					break;
@@ -400,20 +395,20 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	void IAdornment.RecalcLayout(AdornmentItem item, ref Rectangle rect, ref Rectangle rectInternal, int nParam) {
 		switch (item) {
 			case AdornmentItem.Surface: {
-				if (m_host != null && m_MbmDib.Elements != null) {
-					foreach (AdornmentElementEntry entry in m_MbmDib.Elements) {
+				if (m_host != null && m_source.Elements != null) {
+					foreach (AdornmentElementEntry entry in m_source.Elements) {
 						entry.DrawDefault(m_host);
 					}
 				}
-				if ((m_MbmDib.Flags & PainterFlags.MaskExternal) != 0) {
+				if ((m_source.Flags & PainterFlags.MaskExternal) != 0) {
 					if (nParam != 0) {
-						m_b.ApplyInset(ref rect, true, m_MbmDib);
+						m_painter.ApplyInset(ref rect, true, m_source);
 					}
 				} else {
-					rectInternal = m_b.InsetRect(ref rect, ref m_MbmDib.MarginBounds);
+					rectInternal = m_painter.InsetRect(ref rect, ref m_source.MarginBounds);
 
 					if (nParam == 0) {
-						m_b.ApplyInset(ref rect, true, m_MbmDib);
+						m_painter.ApplyInset(ref rect, true, m_source);
 					}
 				}
 				break;
@@ -423,7 +418,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 				break;
 			}
 			case AdornmentItem.InternalRect: {
-				if ((m_MbmDib.Flags & PainterFlags.InternalRect) != 0) {
+				if ((m_source.Flags & PainterFlags.InternalRect) != 0) {
 					RecalcInternalRect(ref rect);
 				}
 				break;
@@ -433,24 +428,24 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 
 	void IAdornment.GetInternalOffset(IAdornment ad, InternalBorder border, out int before, out int after) {
 		if ((border & InternalBorder.Vertical) != 0) {
-			before = m_MbmDib.ContentBounds.Top;
-			after = m_MbmDib.ContentBounds.Height;
+			before = m_source.ContentBounds.Top;
+			after = m_source.ContentBounds.Height;
 		} else {
-			before = m_MbmDib.ContentBounds.Left;
-			after = m_MbmDib.ContentBounds.Width;
+			before = m_source.ContentBounds.Left;
+			after = m_source.ContentBounds.Width;
 		}
 	}
 
 	AdornmentFlags IAdornment.Flags {
 		get {
 			AdornmentFlags flags = AdornmentFlags.PaintProcess;
-			if ((m_MbmDib.Flags & PainterFlags.AdvancedDib) != 0) {
+			if ((m_source.Flags & PainterFlags.AdvancedDib) != 0) {
 				flags |= AdornmentFlags.AdvancedDib;
 			}
-			if ((m_MbmDib.Flags & PainterFlags.MaskExternal) == 0) {
+			if ((m_source.Flags & PainterFlags.MaskExternal) == 0) {
 				flags |= AdornmentFlags.InternalRectUseLayout;
 			}
-			if ((m_MbmDib.Flags & PainterFlags.InternalLine) != 0) {
+			if ((m_source.Flags & PainterFlags.InternalLine) != 0) {
 				flags |= AdornmentFlags.HasLineInternal;
 			}
 			return flags;
@@ -463,7 +458,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		}
 		set {
 			m_host = value;
-			m_b.FrameAmbient = value.FrameAmbient;
+			m_painter.FrameAmbient = value.FrameAmbient;
 			UpdateShadowColor();
 		}
 	}
@@ -472,8 +467,8 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		if (m_host != null) {
 			ElementColor color = ElementColor.None;
 			// adornment has shadow element, then shadow color should be provided
-			if ((m_MbmDib.Flags & PainterFlags.Shadow) == PainterFlags.Shadow) {
-				color = m_MbmDib.ColorSource;
+			if ((m_source.Flags & PainterFlags.Shadow) == PainterFlags.Shadow) {
+				color = m_source.ColorSource;
 			}
 			m_host.SetElementInfo(AdornmentElement.Shadow, color);
 		}
@@ -484,16 +479,16 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	private void DrawFrame(ref PaintInfo pi, ref Rectangle r, ref BorderStyle style) {
 		int nLeftCol, nLeft, nRight;
 		Rectangle rc = new Rectangle(0, 0, 0, 0);
-		m_b.AdjustSize(ref r, m_MbmDib);
+		m_painter.AdjustSize(ref r, m_source);
 		DrawRow(ref pi, ref r, ref style, style.TopLeftCode, style.TopCode, style.TopRightCode, out nLeft, out nRight);
 		style.TopMargin = Math.Max(nLeft, nRight);
 		rc.X = r.Left;
 		rc.Y = r.Top + nLeft;
-		rc.Height = r.Height - (nLeft + m_b.GetSegmentSize(style.BottomLeftCode).Height);
+		rc.Height = r.Height - (nLeft + m_painter.GetSegmentSize(style.BottomLeftCode).Height);
 		nLeftCol = DrawColumn(ref pi, ref rc, nLeft, style.LeftCode, ref style);
 		rc.X = r.Right;
 		rc.Y = r.Top + nRight;
-		rc.Height = r.Height - (nRight + m_b.GetSegmentSize(style.BottomRightCode).Height);
+		rc.Height = r.Height - (nRight + m_painter.GetSegmentSize(style.BottomRightCode).Height);
 		DrawColumn(ref pi, ref rc, nLeft, style.RightCode, ref style);
 		nLeft += nLeftCol;
 		style.SourceY = nLeft;
@@ -508,24 +503,24 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		Rectangle rOrig = rect;
 		int dx, dy;
 		IGraphicsEx gx = pi.gx;
-		if ((m_MbmDib.Flags & PainterFlags.GradientList) != 0 && m_b.FrameAmbient != null) {
-			Rectangle[] rects = m_b.ComputeRects(m_MbmDib.GradientSegments, rect);
+		if ((m_source.Flags & PainterFlags.GradientList) != 0 && m_painter.FrameAmbient != null) {
+			Rectangle[] rects = m_painter.ComputeRects(m_source.GradientSegments, rect);
 			if (rects != null) {
-				Color clrFrom = m_b.FrameAmbient.GetElementColor(m_MbmDib.ColorSource, m_b.FallbackColor);
-				Color clrTo = m_b.FrameAmbient.GetElementColor(m_MbmDib.GradientColor, Color.Empty);
-				Brush gradient = new LinearGradientBrush(rOrig, clrFrom, clrTo, m_MbmDib.GradientMode);
+				Color clrFrom = m_painter.FrameAmbient.GetElementColor(m_source.ColorSource, m_painter.FallbackColor);
+				Color clrTo = m_painter.FrameAmbient.GetElementColor(m_source.GradientColor, Color.Empty);
+				Brush gradient = new LinearGradientBrush(rOrig, clrFrom, clrTo, m_source.GradientMode);
 				pi.gx.FillRectangles(gradient, rects);
 				gradient.Dispose();
 			}
 		}
-		m_b.UpdateColor(m_MbmDib, ref ai);
-		m_b.AdjustSize(ref rect, m_MbmDib);
+		m_painter.UpdateColor(m_source, ref ai);
+		m_painter.AdjustSize(ref rect, m_source);
 		dx = rOrig.Width - rect.Width;
 		dy = rOrig.Height - rect.Height;
 		Rectangle outer;
 		if (ai.clrExternal != Color.Transparent) {
 			brush = new SolidBrush(ai.clrExternal);
-			outer = m_MbmDib.OuterBounds;
+			outer = m_source.OuterBounds;
 			if (outer.Top != 0) {
 				rc = new Rectangle(rOrig.Left, rOrig.Top, rOrig.Width, outer.Top);
 				gx.FillRectangle(brush, rc);
@@ -543,17 +538,16 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 				gx.FillRectangle(brush, rc);
 			}
 			brush.Dispose();
-			if ((m_MbmDib.Flags & PainterFlags.ExternalCorners) != 0) {
-				m_b.DrawCorners(ref pi, ref rOrig);
+			if ((m_source.Flags & PainterFlags.ExternalCorners) != 0) {
+				m_painter.DrawCorners(ref pi, ref rOrig);
 			}
 		}
-		rc = m_b.InsetRect(ref rect, ref m_MbmDib.MarginBounds);
+		rc = m_painter.InsetRect(ref rect, ref m_source.MarginBounds);
 		if (!ai.bNoBack) {
 			BorderHelper.PaintBorderBackground(ref pi, ref rc, ai.adornmentBack, ai.clrBack, null);
 		}
 		ai.rBack = rc;
-		BorderStyle style;
-		style = default(BorderStyle);
+		BorderStyle style = default(BorderStyle);
 		style.Option = BorderOption.None;
 		style.SourceY = 0;
 		style.RowY = rect.Top;
@@ -568,20 +562,20 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		style.LeftCode = BorderCode.OuterLeft;
 		style.RightCode = BorderCode.OuterRight;
 		DrawFrame(ref pi, ref rect, ref style);
-		if (bDrawElements && ai.host != null && m_MbmDib.Elements != null) {
-			foreach (AdornmentElementEntry entry in m_MbmDib.Elements) {
+		if (bDrawElements && ai.host != null && m_source.Elements != null) {
+			foreach (AdornmentElementEntry entry in m_source.Elements) {
 				entry.Draw(ai.host, pi.gx, ref rect);
 			}
 		}
-		m_b.ApplyInset(ref rect, false, m_MbmDib);
+		m_painter.ApplyInset(ref rect, false, m_source);
 	}
 
 	private void DrawInternalPart(ref PaintInfo pi, ref Rectangle rect, InternalBorder border, ref AdornmentInfo ai) {
 		int size, pos;
 		Rectangle rc;
-		if ((m_MbmDib.Flags & PainterFlags.MaskExternal) != 0) {
+		if ((m_source.Flags & PainterFlags.MaskExternal) != 0) {
 			if ((border & InternalBorder.Vertical) != 0) {
-				size = m_MbmDib.Spacing;
+				size = m_source.Spacing;
 				rect.Width -= size;
 				if (border == InternalBorder.Right) {
 					pos = rect.X;
@@ -591,7 +585,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 				}
 				rc = new Rectangle(pos, rect.Y, size, rect.Height);
 			} else {
-				size = m_MbmDib.Gap;
+				size = m_source.Gap;
 				rect.Height -= size;
 				if (border == InternalBorder.Bottom) {
 					pos = rect.Y;
@@ -607,41 +601,40 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		}
 		Rectangle srcRect = new Rectangle(0, 0, 0, 0);
 		Rectangle dst = ai.rBack;
-		BorderStyle style;
-		style = default(BorderStyle);
+		BorderStyle style = default(BorderStyle);
 		int consumed;
 		if ((border & InternalBorder.Vertical) != 0) {
 			if (border == InternalBorder.Left) {
-				if ((m_MbmDib.Flags & PainterFlags.InternalLine) == 0) {
+				if ((m_source.Flags & PainterFlags.InternalLine) == 0) {
 					dst.Width = dst.Left - rect.Left + rect.Width;
-					dst.Width += m_MbmDib.ContentArea.Left;
-					consumed = dst.Width + m_MbmDib.LabelArea.Left;
+					dst.Width += m_source.ContentArea.Left;
+					consumed = dst.Width + m_source.LabelArea.Left;
 				} else {
 					dst.Width = rect.Left - dst.Left + rect.Width;
 					consumed = dst.Width;
 				}
 				ai.rBack.X += consumed;
 			} else {
-				dst.Width = dst.Right - rect.Right + rect.Width - m_MbmDib.ContentArea.Width;
+				dst.Width = dst.Right - rect.Right + rect.Width - m_source.ContentArea.Width;
 				dst.X = ai.rBack.Right - dst.Width;
-				consumed = dst.Width + m_MbmDib.LabelArea.Width;
+				consumed = dst.Width + m_source.LabelArea.Width;
 			}
 			ai.rBack.Width -= consumed;
 		} else {
 			if (border == InternalBorder.Top) {
-				if ((m_MbmDib.Flags & PainterFlags.InternalLine) == 0) {
+				if ((m_source.Flags & PainterFlags.InternalLine) == 0) {
 					dst.Height = dst.Top - rect.Top + rect.Height;
-					dst.Height += m_MbmDib.ContentArea.Top;
-					consumed = dst.Height + m_MbmDib.LabelArea.Top;
+					dst.Height += m_source.ContentArea.Top;
+					consumed = dst.Height + m_source.LabelArea.Top;
 				} else {
 					dst.Height = rect.Top - dst.Top + rect.Height;
 					consumed = dst.Height;
 				}
 				ai.rBack.Y += consumed;
 			} else {
-				dst.Height = dst.Bottom - rect.Bottom + rect.Height - m_MbmDib.ContentArea.Height;
+				dst.Height = dst.Bottom - rect.Bottom + rect.Height - m_source.ContentArea.Height;
 				dst.Y = ai.rBack.Bottom - dst.Height;
-				consumed = dst.Height + m_MbmDib.LabelArea.Height;
+				consumed = dst.Height + m_source.LabelArea.Height;
 			}
 			ai.rBack.Height -= consumed;
 		}
@@ -651,27 +644,27 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		dst = rect;
 		if ((border & InternalBorder.Vertical) != 0) {
 			if (!ai.bNoAdornment) {
-				Size szTop = m_b.GetSegmentSize(BorderCode.SeparatorVertTop);
-				Size szBottom = m_b.GetSegmentSize(BorderCode.SeparatorVertBottom);
+				Size szTop = m_painter.GetSegmentSize(BorderCode.SeparatorVertTop);
+				Size szBottom = m_painter.GetSegmentSize(BorderCode.SeparatorVertBottom);
 				if (border == InternalBorder.Left) {
-					dst.X = dst.Right - m_MbmDib.Spacing;
+					dst.X = dst.Right - m_source.Spacing;
 					style.IsVisible = false;
 				} else {
-					dst.X += m_MbmDib.ContentBounds.Left;
+					dst.X += m_source.ContentBounds.Left;
 					style.IsVisible = true;
 				}
-				dst.Y -= m_MbmDib.ContentBounds.Top;
+				dst.Y -= m_source.ContentBounds.Top;
 				dst.Size = szTop;
-				m_b.DrawCell(ref pi, BorderCode.SeparatorVertTop, ref srcRect, ref dst, ref style);
+				m_painter.DrawCell(ref pi, BorderCode.SeparatorVertTop, ref srcRect, ref dst, ref style);
 				dst.Y += szTop.Height;
-				dst.Height = rect.Height + m_MbmDib.ContentBounds.Top + m_MbmDib.ContentBounds.Height - (szTop.Height + szBottom.Height);
-				dst.Width = m_b.GetSegmentSize(BorderCode.SeparatorVert).Width;
-				m_b.DrawEdge(ref pi, BorderCode.SeparatorVert, ref srcRect, ref dst, m_MbmDib.Thickness.Left, false, ref style);
-				dst.Y = rect.Bottom - szBottom.Height + m_MbmDib.ContentBounds.Height;
+				dst.Height = rect.Height + m_source.ContentBounds.Top + m_source.ContentBounds.Height - (szTop.Height + szBottom.Height);
+				dst.Width = m_painter.GetSegmentSize(BorderCode.SeparatorVert).Width;
+				m_painter.DrawEdge(ref pi, BorderCode.SeparatorVert, ref srcRect, ref dst, m_source.Thickness.Left, false, ref style);
+				dst.Y = rect.Bottom - szBottom.Height + m_source.ContentBounds.Height;
 				dst.Size = szBottom;
-				m_b.DrawCell(ref pi, BorderCode.SeparatorVertBottom, ref srcRect, ref dst, ref style);
+				m_painter.DrawCell(ref pi, BorderCode.SeparatorVertBottom, ref srcRect, ref dst, ref style);
 			}
-			int width = m_MbmDib.ContentBounds.Width;
+			int width = m_source.ContentBounds.Width;
 			if (border == InternalBorder.Right) {
 				rect.X += width;
 			}
@@ -679,27 +672,27 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 			return;
 		}
 		if (!ai.bNoAdornment) {
-			Size szLeft = m_b.GetSegmentSize(BorderCode.SeparatorHorzLeft);
-			Size szRight = m_b.GetSegmentSize(BorderCode.SeparatorHorzRight);
+			Size szLeft = m_painter.GetSegmentSize(BorderCode.SeparatorHorzLeft);
+			Size szRight = m_painter.GetSegmentSize(BorderCode.SeparatorHorzRight);
 			if (border == InternalBorder.Top) {
-				dst.Y = dst.Bottom - m_MbmDib.Gap;
+				dst.Y = dst.Bottom - m_source.Gap;
 				style.IsVisible = false;
 			} else {
-				dst.Y += m_MbmDib.TextBounds.Top;
+				dst.Y += m_source.TextBounds.Top;
 				style.IsVisible = true;
 			}
-			dst.X -= m_MbmDib.TextBounds.Left;
+			dst.X -= m_source.TextBounds.Left;
 			dst.Size = szLeft;
-			m_b.DrawCell(ref pi, BorderCode.SeparatorHorzLeft, ref srcRect, ref dst, ref style);
+			m_painter.DrawCell(ref pi, BorderCode.SeparatorHorzLeft, ref srcRect, ref dst, ref style);
 			dst.X += szLeft.Width;
-			dst.Width = rect.Width + m_MbmDib.TextBounds.Left + m_MbmDib.TextBounds.Width - (szLeft.Width + szRight.Width);
-			dst.Height = m_b.GetSegmentSize(BorderCode.SeparatorHorz).Height;
-			m_b.DrawEdge(ref pi, BorderCode.SeparatorHorz, ref srcRect, ref dst, m_MbmDib.Thickness.Top, true, ref style);
-			dst.X = rect.Right - szRight.Width + m_MbmDib.TextBounds.Width;
+			dst.Width = rect.Width + m_source.TextBounds.Left + m_source.TextBounds.Width - (szLeft.Width + szRight.Width);
+			dst.Height = m_painter.GetSegmentSize(BorderCode.SeparatorHorz).Height;
+			m_painter.DrawEdge(ref pi, BorderCode.SeparatorHorz, ref srcRect, ref dst, m_source.Thickness.Top, true, ref style);
+			dst.X = rect.Right - szRight.Width + m_source.TextBounds.Width;
 			dst.Size = szRight;
-			m_b.DrawCell(ref pi, BorderCode.SeparatorHorzRight, ref srcRect, ref dst, ref style);
+			m_painter.DrawCell(ref pi, BorderCode.SeparatorHorzRight, ref srcRect, ref dst, ref style);
 		}
-		int height = m_MbmDib.TextBounds.Height;
+		int height = m_source.TextBounds.Height;
 		if (border == InternalBorder.Bottom) {
 			rect.Y += height;
 		}
@@ -708,16 +701,16 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 
 	private void DrawInternalRect(ref PaintInfo pi, ref Rectangle rect, ref AdornmentInfo ai) {
 		BorderCode top, left, right, bottom;
-		IAdornment inner = m_b.Adornment;
+		IAdornment inner = m_painter.Adornment;
 		if (inner != null) {
 			Color clrSave = ai.clrExternal;
-			ai.clrExternal = m_b.Color;
+			ai.clrExternal = m_painter.Color;
 			inner.Draw(AdornmentItem.Surface, pi.gx, ref rect, ref ai, ref pi);
 			ai.clrExternal = clrSave;
 			return;
 		}
-		m_b.AdjustSize(ref rect, m_MbmDib);
-		if ((m_MbmDib.Flags & PainterFlags.InternalRectExtra) == 0) {
+		m_painter.AdjustSize(ref rect, m_source);
+		if ((m_source.Flags & PainterFlags.InternalRectExtra) == 0) {
 			top = BorderCode.SeparatorHorz;
 			left = BorderCode.SeparatorVert;
 			right = BorderCode.SeparatorVert;
@@ -728,11 +721,10 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 			right = BorderCode.InnerRight;
 			bottom = BorderCode.InnerBottom;
 		}
-		BorderStyle style;
-		style = default(BorderStyle);
+		BorderStyle style = default(BorderStyle);
 		style.Option = BorderOption.InternalRect;
 		if (ai.clrBack != ai.clrExternal && ai.clrBack != Color.Transparent) {
-			style.Option = style.Option | BorderOption.FillBack;
+			style.Option |= BorderOption.FillBack;
 		}
 		style.SourceY = 0;
 		style.RowY = rect.Top;
@@ -747,7 +739,7 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 		style.LeftCode = left;
 		style.RightCode = right;
 		if ((style.Option & BorderOption.FillBack) != 0) {
-			Rectangle[] rects = m_b.ComputeRects(m_MbmDib.Segments, rect);
+			Rectangle[] rects = m_painter.ComputeRects(m_source.Segments, rect);
 			if (rects != null) {
 				Brush brush = new SolidBrush(ai.clrBack);
 				pi.gx.FillRectangles(brush, rects);
@@ -761,51 +753,51 @@ public sealed class ImageBorder : MarshalByRefObject, IAdornment, IDisposable, I
 	private void RecalcInternalPart(ref Rectangle rect, ref Rectangle rectInternal, InternalBorder border) {
 		int size;
 		int offset = 0;
-		bool masked = (m_MbmDib.Flags & PainterFlags.MaskExternal) != 0;
+		bool masked = (m_source.Flags & PainterFlags.MaskExternal) != 0;
 		if (masked) {
-			m_b.ApplyInset(ref rect, true, m_MbmDib);
+			m_painter.ApplyInset(ref rect, true, m_source);
 		}
 		if ((border & InternalBorder.Vertical) != 0) {
 			if (masked) {
-				size = m_MbmDib.Spacing;
+				size = m_source.Spacing;
 			} else {
-				size = m_MbmDib.ContentBounds.Width;
+				size = m_source.ContentBounds.Width;
 			}
 			if (border == InternalBorder.Right) {
-				offset = m_MbmDib.LabelArea.Width;
+				offset = m_source.LabelArea.Width;
 				rect.X += size;
 				rectInternal.X += offset;
 			} else {
-				offset = m_MbmDib.LabelArea.Left;
+				offset = m_source.LabelArea.Left;
 			}
 			rect.Width -= size;
 			rectInternal.Width -= offset;
 			return;
 		}
 		if (masked) {
-			size = m_MbmDib.Gap;
+			size = m_source.Gap;
 		} else {
-			size = m_MbmDib.TextBounds.Height;
+			size = m_source.TextBounds.Height;
 		}
 		if (border == InternalBorder.Bottom) {
-			offset = m_MbmDib.LabelArea.Height;
+			offset = m_source.LabelArea.Height;
 			rect.Y += size;
 			rectInternal.Y += offset;
 		} else {
-			offset = m_MbmDib.LabelArea.Top;
+			offset = m_source.LabelArea.Top;
 		}
 		rect.Height -= size;
 		rectInternal.Height -= offset;
 	}
 
 	private void RecalcInternalRect(ref Rectangle rect) {
-		IAdornment inner = m_b.Adornment;
+		IAdornment inner = m_painter.Adornment;
 		if (inner != null) {
 			Rectangle rectInternal = rect;
 			inner.RecalcLayout(AdornmentItem.Surface, ref rect, ref rectInternal, 0);
 			return;
 		}
-		rect = m_b.InsetRect(ref rect, ref m_MbmDib.InnerBounds);
+		rect = m_painter.InsetRect(ref rect, ref m_source.InnerBounds);
 	}
 
 	#region ImageBorderConverter

@@ -13,8 +13,8 @@ namespace SysaVo.ChartFX.Borders.Tests
 		static BorderPainter Painter(ImageBorderType type, out BorderBase res)
 		{
 			ImageBorder border = new ImageBorder(type);
-			res = (BorderBase)typeof(ImageBorder).GetField("m_MbmDib", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(border);
-			return (BorderPainter)typeof(ImageBorder).GetField("m_b", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(border);
+			res = (BorderBase)typeof(ImageBorder).GetField("m_source", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(border);
+			return (BorderPainter)typeof(ImageBorder).GetField("m_painter", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(border);
 		}
 
 		[Fact]
@@ -70,7 +70,7 @@ namespace SysaVo.ChartFX.Borders.Tests
 		{
 			// a border with edges that tile by their thickness: its mask's edge pieces are sliced, the rest stay shared
 			ImageBorder border = new ImageBorder(BorderTests.UserBorder("CornerMask, MaskScale", 2));
-			ImageSet mask = ((BorderPainterSource)typeof(ImageBorder).GetField("m_MbmDib", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(border)).MaskImages;
+			ImageSet mask = ((BorderPainterSource)typeof(ImageBorder).GetField("m_source", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(border)).MaskImages;
 			Assert.Equal(new Rectangle(0, 0, 8, 3), mask[BorderCode.OuterTop].Bounds);
 			Assert.Equal(new Size(16, 3), mask[BorderCode.OuterTop].Image.Size);
 			Assert.Equal(new Rectangle(0, 0, 3, 8), mask[BorderCode.OuterLeft].Bounds);

@@ -15,8 +15,8 @@ namespace SysaVo.ChartFX.Borders
 		internal IFrameAmbient FrameAmbient;
 		private BorderBase res;
 
-		public abstract void DrawCell(ref PaintInfo pi, BorderCode shape, ref Rectangle recDst, ref Rectangle recPad, ref BorderStyle backFlags);
-		public abstract void DrawEdge(ref PaintInfo pi, BorderCode shape, ref Rectangle recDst, ref Rectangle recPad, int extent, bool vert, ref BorderStyle backFlags);
+		public abstract void DrawCell(ref PaintInfo pi, BorderCode shape, ref Rectangle rBounds, ref Rectangle rSquare, ref BorderStyle style);
+		public abstract void DrawEdge(ref PaintInfo pi, BorderCode shape, ref Rectangle rBounds, ref Rectangle rSquare, int extent, bool vert, ref BorderStyle style);
 		public abstract Size GetSegmentSize(BorderCode shape);
 		public abstract void DrawCorners(ref PaintInfo pi, ref Rectangle rLogicalShift);
 

@@ -8,108 +8,108 @@ namespace SysaVo.ChartFX.Borders
 {
 	internal sealed class DefaultBorderPainter : BorderPainter
 	{
-		BorderPainterSource painter;
+		BorderPainterSource source;
 		internal ImageSet				Images;
 		internal ImageSet				MaskImages;
 		internal PainterFlags			Flags;
 
-		public DefaultBorderPainter(BorderPainterSource painter) : base(painter)
+		public DefaultBorderPainter(BorderPainterSource source) : base(source)
 		{
-			this.painter = painter;
-			Images = painter.BorderImages;
-			MaskImages = painter.MaskImages;
-			Flags = painter.Flags;
+			this.source = source;
+			Images = source.BorderImages;
+			MaskImages = source.MaskImages;
+			Flags = source.Flags;
 
 			if ((Flags & PainterFlags.InternalRectObj) != 0)
-				SetDefaultBorder(painter.Type);
+				SetDefaultBorder(source.Type);
 		}
 
 		#region painter abstracts
-		public override void DrawCell(ref PaintInfo pi, BorderCode shape, ref Rectangle rBounds, ref Rectangle rSquare, ref BorderStyle backFlags)
+		public override void DrawCell(ref PaintInfo pi, BorderCode shape, ref Rectangle rBounds, ref Rectangle rSquare, ref BorderStyle style)
 		{
-			if ((Flags & PainterFlags.CornerMask) != 0 && (backFlags.Option & BorderOption.NoBackground) == 0)
+			if ((Flags & PainterFlags.CornerMask) != 0 && (style.Option & BorderOption.NoBackground) == 0)
 			{
-				BorderHelper.PaintBorderBackground(ref pi, ref rSquare, null, backFlags.PrimaryColor, null);
+				BorderHelper.PaintBorderBackground(ref pi, ref rSquare, null, style.PrimaryColor, null);
 			}
 			Graphics g = pi.gx.Graphics;
 			ImageSlice msMask = MaskImages[shape];
-			ImageSlice msdst = Images[shape];
+			ImageSlice msImage = Images[shape];
 
 			g.DrawImage(msMask.Image, rSquare, msMask.Bounds.X, msMask.Bounds.Y, msMask.Bounds.Width, msMask.Bounds.Height, GraphicsUnit.Pixel, ImageAttrs);
-			if (msdst.Image != null)
-				g.DrawImage(msdst.Image, rSquare, msdst.Bounds, GraphicsUnit.Pixel);
+			if (msImage.Image != null)
+				g.DrawImage(msImage.Image, rSquare, msImage.Bounds, GraphicsUnit.Pixel);
 		}
 
-		public override void DrawEdge(ref PaintInfo pi, BorderCode shape, ref Rectangle rBounds, ref Rectangle rSquare, int extent, bool vert, ref BorderStyle backFlags)
+		public override void DrawEdge(ref PaintInfo pi, BorderCode shape, ref Rectangle rBounds, ref Rectangle rSquare, int extent, bool vert, ref BorderStyle style)
 		{
 			ImageSlice msMask = MaskImages[shape];
-			ImageSlice msdst = Images[shape];
-			Rectangle rcMaskOri = msdst.Bounds;
-			Rectangle rcMaskMask = msMask.Bounds;
+			ImageSlice msImage = Images[shape];
+			Rectangle rcImage = msImage.Bounds;
+			Rectangle rcMask = msMask.Bounds;
 
-			int	xMaskOri = rcMaskMask.X, yMaskOri = rcMaskMask.Y, widthMaskOri = rcMaskMask.Width, heightMaskOri = rcMaskMask.Height;
-			int	xMask = rcMaskOri.X, yMask = rcMaskOri.Y, widthMask = rcMaskOri.Width, heightMask = rcMaskOri.Height;
+			int	xMask = rcMask.X, yMask = rcMask.Y, widthMask = rcMask.Width, heightMask = rcMask.Height;
+			int	xImage = rcImage.X, yImage = rcImage.Y, widthImage = rcImage.Width, heightImage = rcImage.Height;
 
 			bool drawLines = false;
 			Graphics g = pi.gx.Graphics;
 			if ((Flags & PainterFlags.MaskScale) == 0 || extent == 0)
 			{
 				if (vert)
-					g.DrawImage(MaskImages[shape].Image, rSquare, xMaskOri + 1, yMaskOri, widthMaskOri - 2, heightMaskOri, GraphicsUnit.Pixel, ImageAttrs);
+					g.DrawImage(MaskImages[shape].Image, rSquare, xMask + 1, yMask, widthMask - 2, heightMask, GraphicsUnit.Pixel, ImageAttrs);
 				else
-					g.DrawImage(MaskImages[shape].Image, rSquare, xMaskOri, yMaskOri + 1, widthMaskOri, heightMaskOri - 2, GraphicsUnit.Pixel, ImageAttrs);
+					g.DrawImage(MaskImages[shape].Image, rSquare, xMask, yMask + 1, widthMask, heightMask - 2, GraphicsUnit.Pixel, ImageAttrs);
 			}
 			else
 				drawLines = true;
 
 			if (extent == 0)
 			{
-				if (msdst.Image != null)
+				if (msImage.Image != null)
 				{
 					if (vert)
-						g.DrawImage(msdst.Image, rSquare, xMask + 1, yMask, widthMask - 2, heightMask, GraphicsUnit.Pixel);
+						g.DrawImage(msImage.Image, rSquare, xImage + 1, yImage, widthImage - 2, heightImage, GraphicsUnit.Pixel);
 					else
-						g.DrawImage(msdst.Image, rSquare, xMask, yMask + 1, widthMask, heightMask - 2, GraphicsUnit.Pixel);
+						g.DrawImage(msImage.Image, rSquare, xImage, yImage + 1, widthImage, heightImage - 2, GraphicsUnit.Pixel);
 				}
 				return;
 			}
 
 			int	nXDst = rSquare.Left, nYDst = rSquare.Top;
 			int	nXDstR, nYDstB;
-			Rectangle	dst = new Rectangle(nXDst, nYDst, rcMaskOri.Width, rcMaskOri.Height);
+			Rectangle	dst = new Rectangle(nXDst, nYDst, rcImage.Width, rcImage.Height);
 			if (vert)
 			{
 				if (drawLines)
 				{
-					nXDstR = rSquare.Right - widthMaskOri;
-					while (nXDst <= nXDstR)
-					{
-						g.DrawImage(MaskImages[shape].Image, dst, xMaskOri, yMaskOri, widthMaskOri, heightMaskOri, GraphicsUnit.Pixel, ImageAttrs);
-						dst.X += widthMaskOri;
-						nXDst += widthMaskOri;
-					}
-					if (nXDst < rSquare.Right)
-					{
-						dst.Width = rSquare.Right - nXDst;
-						g.DrawImage(MaskImages[shape].Image, dst, xMaskOri, yMaskOri, dst.Width, heightMaskOri, GraphicsUnit.Pixel, ImageAttrs);
-					}
-
-					nXDst = rSquare.Left;
-					dst = new Rectangle(nXDst, nYDst, rcMaskOri.Width, rcMaskOri.Height);
-				}
-				if (msdst.Image != null)
-				{
 					nXDstR = rSquare.Right - widthMask;
 					while (nXDst <= nXDstR)
 					{
-						g.DrawImage(Images[shape].Image, dst, xMask, yMask, widthMask, heightMask, GraphicsUnit.Pixel);
+						g.DrawImage(MaskImages[shape].Image, dst, xMask, yMask, widthMask, heightMask, GraphicsUnit.Pixel, ImageAttrs);
 						dst.X += widthMask;
 						nXDst += widthMask;
 					}
 					if (nXDst < rSquare.Right)
 					{
 						dst.Width = rSquare.Right - nXDst;
-						g.DrawImage(Images[shape].Image, dst, xMask, yMask, dst.Width, heightMask, GraphicsUnit.Pixel);
+						g.DrawImage(MaskImages[shape].Image, dst, xMask, yMask, dst.Width, heightMask, GraphicsUnit.Pixel, ImageAttrs);
+					}
+
+					nXDst = rSquare.Left;
+					dst = new Rectangle(nXDst, nYDst, rcImage.Width, rcImage.Height);
+				}
+				if (msImage.Image != null)
+				{
+					nXDstR = rSquare.Right - widthImage;
+					while (nXDst <= nXDstR)
+					{
+						g.DrawImage(Images[shape].Image, dst, xImage, yImage, widthImage, heightImage, GraphicsUnit.Pixel);
+						dst.X += widthImage;
+						nXDst += widthImage;
+					}
+					if (nXDst < rSquare.Right)
+					{
+						dst.Width = rSquare.Right - nXDst;
+						g.DrawImage(Images[shape].Image, dst, xImage, yImage, dst.Width, heightImage, GraphicsUnit.Pixel);
 					}
 				}
 			}
@@ -117,36 +117,36 @@ namespace SysaVo.ChartFX.Borders
 			{
 				if (drawLines)
 				{
-					nYDstB = rSquare.Bottom - heightMaskOri;
-					while (nYDst <= nYDstB)
-					{
-						g.DrawImage(MaskImages[shape].Image, dst, xMaskOri, yMaskOri, widthMaskOri, heightMaskOri, GraphicsUnit.Pixel, ImageAttrs);
-						dst.Y += heightMaskOri;
-						nYDst += heightMaskOri;
-					}
-					if (nYDst < rSquare.Bottom)
-					{
-						dst.Height = rSquare.Bottom - nYDst;
-						g.DrawImage(MaskImages[shape].Image, dst, xMaskOri, yMaskOri, widthMaskOri, dst.Height, GraphicsUnit.Pixel, ImageAttrs);
-					}
-
-					nYDst = rSquare.Top;
-					dst = new Rectangle(nXDst, nYDst, rcMaskOri.Width, rcMaskOri.Height);
-				}
-
-				if (msdst.Image != null)
-				{
 					nYDstB = rSquare.Bottom - heightMask;
 					while (nYDst <= nYDstB)
 					{
-						g.DrawImage(Images[shape].Image, dst, rcMaskOri, GraphicsUnit.Pixel);
+						g.DrawImage(MaskImages[shape].Image, dst, xMask, yMask, widthMask, heightMask, GraphicsUnit.Pixel, ImageAttrs);
 						dst.Y += heightMask;
 						nYDst += heightMask;
 					}
 					if (nYDst < rSquare.Bottom)
 					{
 						dst.Height = rSquare.Bottom - nYDst;
-						g.DrawImage(Images[shape].Image, dst, rcMaskOri.X, rcMaskOri.Y, widthMask, dst.Height, GraphicsUnit.Pixel);
+						g.DrawImage(MaskImages[shape].Image, dst, xMask, yMask, widthMask, dst.Height, GraphicsUnit.Pixel, ImageAttrs);
+					}
+
+					nYDst = rSquare.Top;
+					dst = new Rectangle(nXDst, nYDst, rcImage.Width, rcImage.Height);
+				}
+
+				if (msImage.Image != null)
+				{
+					nYDstB = rSquare.Bottom - heightImage;
+					while (nYDst <= nYDstB)
+					{
+						g.DrawImage(Images[shape].Image, dst, rcImage, GraphicsUnit.Pixel);
+						dst.Y += heightImage;
+						nYDst += heightImage;
+					}
+					if (nYDst < rSquare.Bottom)
+					{
+						dst.Height = rSquare.Bottom - nYDst;
+						g.DrawImage(Images[shape].Image, dst, rcImage.X, rcImage.Y, widthImage, dst.Height, GraphicsUnit.Pixel);
 					}
 				}
 			}
@@ -200,18 +200,18 @@ namespace SysaVo.ChartFX.Borders
 
 		#region Mask-Related Logical Offsets
 
-		public override Size GetSegmentSize(BorderCode state)
+		public override Size GetSegmentSize(BorderCode shape)
 		{
 			ImageSet selInfo = Images.IsEmpty ? MaskImages : Images;
-			if (((int) state & 0x1f) != 0)
+			if ((shape & BorderCode.PieceMask) != 0)
 			{
-				if (selInfo[state].Image != null)
-					return selInfo[state].Bounds.Size;
-				return MaskImages[state].Bounds.Size;
+				if (selInfo[shape].Image != null)
+					return selInfo[shape].Bounds.Size;
+				return MaskImages[shape].Bounds.Size;
 			}
 
 			BorderCode first, second;
-			switch (state)
+			switch (shape)
 			{
 				case BorderCode.TopInfluence:
 					first = BorderCode.OuterTopLeft;

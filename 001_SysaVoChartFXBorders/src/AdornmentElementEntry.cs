@@ -15,13 +15,13 @@ namespace SysaVo.ChartFX.Borders
 			Offset = BorderBase.ReadRectangle(resExtractor);
 		}
 
-		public void	DrawDefault(IAdornmentHost pi)
+		public void	DrawDefault(IAdornmentHost host)
 		{
 			Rectangle rect = new Rectangle(0, 0, 0, 0);
-			pi.DrawElement(null, Element, ref rect);
+			host.DrawElement(null, Element, ref rect);
 		}
 
-		public void Draw(IAdornmentHost pi, IGraphicsEx g, ref Rectangle r)
+		public void Draw(IAdornmentHost host, IGraphicsEx g, ref Rectangle r)
 		{
 			Rectangle rTotal = r;
 			rTotal.X += Offset.X;
@@ -35,7 +35,7 @@ namespace SysaVo.ChartFX.Borders
 			else
 				rTotal.Height = Offset.Height;
 
-			pi.DrawElement(g, Element, ref rTotal);
+			host.DrawElement(g, Element, ref rTotal);
 		}
 	}
 }

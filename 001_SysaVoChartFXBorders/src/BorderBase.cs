@@ -172,12 +172,12 @@ namespace SysaVo.ChartFX.Borders
 		{
 		}
 
-		public static	PainterFlags		ReadFlags(IBorderSource bx, string bmp24FileName, out string configName)
+		public static	PainterFlags		ReadFlags(IBorderSource bx, string dataName, out string configName)
 		{
 			PainterFlags flags = (PainterFlags) 0;
 			configName = null;
 
-			if (bx.OpenData(bmp24FileName))
+			if (bx.OpenData(dataName))
 			{
 				flags = (PainterFlags) ExtractEnum(bx, typeof(PainterFlags));
 				if ((flags & PainterFlags.InternalRectObj) != 0)

@@ -9,26 +9,26 @@ namespace SysaVo.ChartFX.Borders
 
 	internal sealed class CompositeBorderSource : IBorderSource
 	{
-		private ArrayList classes;
+		private ArrayList sources;
 		
 		// constructors
 
 		public CompositeBorderSource()
 		{
-			classes = new ArrayList();
+			sources = new ArrayList();
 		}
 
 		internal void AddSource(IBorderSource extractor)
 		{
-			classes.Add(extractor);
+			sources.Add(extractor);
 		}
 
 		public Icon GetIcon(string sName)
 		{
 			Icon icon;
-			foreach (IBorderSource border in classes)
+			foreach (IBorderSource source in sources)
 			{
-				icon = border.GetIcon(sName);
+				icon = source.GetIcon(sName);
 				if (icon != null)
 					return icon;
 			}
@@ -38,9 +38,9 @@ namespace SysaVo.ChartFX.Borders
 		public Image GetImage(string sName)
 		{
 			Image image;
-			foreach (IBorderSource border in classes)
+			foreach (IBorderSource source in sources)
 			{
-				image = border.GetImage(sName);
+				image = source.GetImage(sName);
 				if (image != null)
 					return image;
 			}
@@ -49,38 +49,38 @@ namespace SysaVo.ChartFX.Borders
 
 		public int GetInteger()
 		{
-			return ((IBorderSource)classes[0]).GetInteger();
+			return ((IBorderSource)sources[0]).GetInteger();
 		}
 
 		public string GetString()
 		{
-			return ((IBorderSource)classes[0]).GetString();
+			return ((IBorderSource)sources[0]).GetString();
 		}
 
 		public bool OpenData(string sName)
 		{
-			return ((IBorderSource)classes[0]).OpenData(sName);
+			return ((IBorderSource)sources[0]).OpenData(sName);
 		}
 
 		public void CloseData()
 		{
-			((IBorderSource)classes[0]).CloseData();
+			((IBorderSource)sources[0]).CloseData();
 		}
 
 		public string GetNameMask(string sBase, string sFull, string sExtension, BorderNameFlags flags)
 		{
-			return ((IBorderSource)classes[0]).GetNameMask(sBase, sFull, sExtension, flags);
+			return ((IBorderSource)sources[0]).GetNameMask(sBase, sFull, sExtension, flags);
 		}
 
 		public IBorderSource GetExtractor(string sFullName)
 		{
-			return ((IBorderSource)classes[0]).GetExtractor(sFullName);
+			return ((IBorderSource)sources[0]).GetExtractor(sFullName);
 		}
 
 		public void Dispose()
 		{
-			foreach (IBorderSource border in classes)
-				border.Dispose();
+			foreach (IBorderSource source in sources)
+				source.Dispose();
 		}
 	}
 	#endregion

@@ -1,6 +1,3 @@
-#define TRACE  
-#define DEBUG  
- 
 using System;
 using System.ComponentModel; 
 using System.Drawing;
@@ -352,7 +349,7 @@ namespace SysaVo.ChartFX.Borders
             gx.Graphics = null;
         }
 
-        AdornmentFlags IAdornment.Draw(AdornmentItem items, IGraphicsEx g, ref  Rectangle rc, ref AdornmentInfo info, ref PaintInfo pinfo)
+        AdornmentFlags IAdornment.Draw(AdornmentItem item, IGraphicsEx g, ref  Rectangle rc, ref AdornmentInfo info, ref PaintInfo pinfo)
         {
             Rectangle rect;
 

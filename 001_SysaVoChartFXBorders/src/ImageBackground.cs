@@ -1,6 +1,3 @@
-#define TRACE  
-#define DEBUG  
- 
 using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;

@@ -110,9 +110,7 @@ namespace SysaVo.ChartFX.Borders
 
 		internal static string GetResourceBaseName(string sResource)
 		{
-			ImageBorderType itType = ImageBorderType.Embed;
-			Type type = itType.GetType();
-			return type.Namespace + "." + sResource;
+			return typeof(ImageBorderType).Namespace + "." + sResource;
 		}
 
 		internal static ResourceManager CreateResourceManager(string sResource)

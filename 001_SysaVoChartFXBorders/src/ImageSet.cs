@@ -22,7 +22,7 @@ namespace SysaVo.ChartFX.Borders
 		// cuts a piece out of the shared bitmap into a bitmap of its own, repeated along its tiling direction
 		public void Slice(BorderCode shape, bool tile)
 		{
-			int index = unchecked((int) shape) & 0x1f;
+			int index = (int) (shape & BorderCode.PieceMask);
 			if (allShapes == null || index >= allShapes.Length)
 				return;
 

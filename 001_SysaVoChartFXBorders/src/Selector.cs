@@ -86,7 +86,7 @@ namespace SysaVo.ChartFX.Borders
 		{
 			get
 			{
-				int index = unchecked((int) shape) & 0x1f;
+				int index = (int) (shape & BorderCode.PieceMask);
 				if (allShapes == null || index >= allShapes.Length)
 					return new ImageSlice(Rectangle.Empty, null);
 
